@@ -1,0 +1,430 @@
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports PeldaLin
+Imports System.Data.SqlClient
+Imports System.Security.Cryptography
+
+''' <summary>
+''' Each instance holds one bank account row and also acts as the filter for Find, where every
+''' non-empty ID field narrows the search. The data helper passed to New is used for every query.
+''' </summary>
+<Serializable()> Public Class CustomerBanks
+    Private data As PeldaLinHelper
+    Private strUID As String
+    Private strCustomerID As String
+    Private strCompanyID As String
+    Private strBankID As String
+    Private strAcctNo As String
+    ''' <summary>
+    ''' The default ActiveOnly means Find skips deactivated accounts unless told otherwise.
+    ''' </summary>
+    Private intBankType As Integer = BankTypes.ActiveOnly
+    Private strMemo As String
+    Private bDummyMode As Integer
+    Private bActive As Boolean = True
+
+    Private dtLastUsed As DateTime
+    Public Property MakerID As String
+    Public Property OrderByFieldValue As String
+
+    Public Property DataConnection() As PeldaLinHelper
+        Get
+            Return data
+        End Get
+        Set(ByVal value As PeldaLinHelper)
+            data = value
+        End Set
+    End Property
+
+    Public ReadOnly Property LastUsed() As DateTime
+        Get
+            Return dtLastUsed
+        End Get
+    End Property
+
+    Public ReadOnly Property UID() As String
+        Get
+            Return strUID
+        End Get
+    End Property
+
+    Public Property CustomerID() As String
+        Get
+            Return strCustomerID
+        End Get
+        Set(ByVal value As String)
+            strCustomerID = value
+        End Set
+    End Property
+
+    Public Property CompanyID() As String
+        Get
+            Return strCompanyID
+        End Get
+        Set(ByVal value As String)
+            strCompanyID = value
+        End Set
+    End Property
+
+    Public Property BankID() As String
+        Get
+            Return strBankID
+        End Get
+        Set(ByVal value As String)
+            strBankID = value
+        End Set
+    End Property
+
+    Public Property AccountNumber() As String
+        Get
+            Return strAcctNo
+        End Get
+        Set(ByVal value As String)
+            strAcctNo = value
+        End Set
+    End Property
+
+    Public Property BankType() As BankTypes
+        Get
+            Return intBankType
+        End Get
+        Set(ByVal value As BankTypes)
+            intBankType = value
+        End Set
+    End Property
+
+    Public Property Memo() As String
+        Get
+            Return strMemo
+        End Get
+        Set(ByVal value As String)
+            strMemo = value
+        End Set
+    End Property
+
+    Public Property Active() As Boolean
+        Get
+            Return bActive
+        End Get
+        Set(ByVal value As Boolean)
+            bActive = value
+        End Set
+    End Property
+
+    Public Property DummyMode As Integer
+        Get
+            Return bDummyMode
+        End Get
+        Set(value As Integer)
+            bDummyMode = value
+        End Set
+    End Property
+
+    Public Function Find() As CustomerBanks()
+        Return Find(False)
+
+    End Function
+
+    Public Function Find(ByVal TopN As Integer) As CustomerBanks()
+        Return Find(OrderByTypes.None, Direction.Ascending, False, TopN)
+    End Function
+
+    Public Function Find(ByVal IncludeInactive As Boolean) As CustomerBanks()
+        Return Find(OrderByTypes.None, Direction.Ascending, IncludeInactive, 0)
+    End Function
+
+    Public Function Find(ByVal OrderBy As OrderByTypes, ByVal Direction As Direction, ByVal IncludeInactive As Boolean) As CustomerBanks()
+        Return Find(OrderBy, Direction, IncludeInactive, 0)
+    End Function
+
+    Public Function Find(ByVal OrderBy As OrderByTypes, ByVal Direction As Direction, ByVal IncludeInactive As Boolean, ByVal TopN As Integer) As CustomerBanks()
+        Try
+            ' A TopN of 0 means no practical limit, so it becomes a very large TOP value rather
+            ' than TOP 0.
+            If TopN = 0 Then TopN = 1000000000
+            Dim d As DataSet
+            Dim db(-1) As CustomerBanks
+            Dim i As Integer
+            Dim strBase As String = ""
+            Dim strOrderBy As String = ""
+
+            strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.CustomerID", strCustomerID, DataType.oString, True)
+            strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.CompanyID", strCompanyID, DataType.oString, True)
+            strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.MakerID", MakerID, DataType.oString, True)
+            strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.BankID", strBankID, DataType.oString, True)
+            strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.AcctNo", strAcctNo, DataType.oString, True)
+            ' This overwrites the BankType property itself, so later calls on this same object
+            ' also return inactive accounts.
+            If IncludeInactive Then BankType = BankTypes.AllBanks
+
+            ' AllBanks matches no case here, so no Active condition is added for it.
+            Select Case BankType
+                Case BankTypes.ActiveOnly
+                    strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", 1, DataType.oNumber)
+                Case BankTypes.InactiveOnly
+                    strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", 0, DataType.oNumber)
+            End Select
+
+            strOrderBy = ""
+            Select Case OrderBy
+                Case OrderByTypes.None
+                    ' Only this branch leaves out WHERE when no condition was built.
+                    If strBase = "" Then
+                        strBase = "SELECT TOP " & TopN & " * FROM CustBanks "
+                    Else
+                        strBase = "SELECT TOP " & TopN & " * FROM CustBanks WHERE " & strBase
+                    End If
+                Case OrderByTypes.Customer
+                    ' The join variants always add WHERE, so at least one condition must be
+                    ' present. The default ActiveOnly filter supplies one.
+                    strBase = "SELECT TOP " & TopN & " CustBanks.UID, CustBanks.CustomerID, CustBanks.CompanyID, CustBanks.MakerID, CustBanks.BankID, CustBanks.AcctNo, CustBanks.Active, CustBanks.Memo, CustBanks.LastUsed, CustomerLast, CustomerFirst FROM CustBanks" & _
+                              " INNER JOIN Customers ON Customers.CustomerID = CustBanks.CustomerID" & _
+                              " WHERE " & strBase
+                    strOrderBy = "CustomerLast"
+                Case OrderByTypes.Company
+                    strBase = "SELECT TOP " & TopN & " CustBanks.UID, CustBanks.CustomerID, CustBanks.CompanyID, CustBanks.MakerID, CustBanks.BankID, CustBanks.AcctNo, CustBanks.Active, CustBanks.Memo, CustBanks.LastUsed, CompanyName FROM CustBanks" & _
+                              " INNER JOIN Company ON Company.CompanyID = CustBanks.CompanyID" & _
+                              " WHERE " & strBase
+                    strOrderBy = "CompanyName"
+                ' Company is joined under the alias Maker, so CompanyName here is the maker's
+                ' name, not the account's company.
+                Case OrderByTypes.Maker
+                    strBase = "SELECT TOP " & TopN & " CustBanks.UID, CustBanks.CustomerID, CustBanks.CompanyID, CustBanks.MakerID, CustBanks.BankID, CustBanks.AcctNo, CustBanks.Active, CustBanks.Memo, CustBanks.LastUsed, CompanyName FROM CustBanks" & _
+                              " INNER JOIN Company AS Maker ON Maker.CompanyID = CustBanks.MakerID" & _
+                              " WHERE " & strBase
+                    strOrderBy = "CompanyName"
+                Case OrderByTypes.Bank
+                    strBase = "SELECT TOP " & TopN & " CustBanks.UID, CustBanks.CustomerID, CustBanks.CompanyID, CustBanks.MakerID, CustBanks.BankID, CustBanks.AcctNo, CustBanks.Active, CustBanks.Memo, CustBanks.LastUsed, BankName FROM CustBanks" & _
+                              " INNER JOIN Banks ON Banks.BankID = CustBanks.BankID" & _
+                              " WHERE " & strBase
+                    strOrderBy = "BankName"
+            End Select
+            ' This cuts from one character before the last AND, which removes the trailing " AND"
+            ' joiner left after the final condition.
+            If strBase.IndexOf("AND") <> -1 Then
+                strBase = strBase.Substring(0, strBase.LastIndexOf("AND") - 1)
+            End If
+            If strOrderBy <> "" Then
+                Select Case Direction
+                    Case Direction.Ascending
+                        strBase &= " ORDER BY " & strOrderBy & " ASC"
+                    Case Direction.Descending
+                        strBase &= " ORDER BY " & strOrderBy & " DESC"
+                End Select
+            End If
+            d = data.ExecuteDataset(data.GetConnectionString, strBase)
+
+            ' With no rows this becomes a zero-length array, so callers get an empty array rather
+            ' than Nothing.
+            ReDim db(d.Tables(0).Rows.Count - 1)
+            For i = 0 To d.Tables(0).Rows.Count - 1
+                db(i) = New CustomerBanks(data)
+                db(i).strUID = d.Tables(0).Rows(i)("UID")
+                db(i).CustomerID = d.Tables(0).Rows(i)("CustomerID")
+                db(i).CompanyID = d.Tables(0).Rows(i)("CompanyID")
+                db(i).BankID = d.Tables(0).Rows(i)("BankID")
+                db(i).AccountNumber = d.Tables(0).Rows(i)("AcctNo")
+                ' The row's Active value (1 or 0) is stored in BankType as ActiveOnly or
+                ' InactiveOnly. The Active property keeps its default of True.
+                db(i).BankType = d.Tables(0).Rows(i)("Active")
+                db(i).Memo = d.Tables(0).Rows(i)("Memo")
+                db(i).dtLastUsed = d.Tables(0).Rows(i)("LastUsed")
+                db(i).MakerID = d.Tables(0).Rows(i)("MakerID")
+                ' For a customer sort, the first name stands in when the last name is empty, so
+                ' nameless rows still get a sort label.
+                If strOrderBy = "CustomerLast" Then
+                    If d.Tables(0).Rows(i)("CustomerLast") = "" Then
+                        If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)("CustomerFirst")
+                    Else
+                        If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)("CustomerLast")
+                    End If
+                Else
+                    If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)(strOrderBy)
+                End If
+            Next
+            Return db
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    Public Function GetCustomerBank(ByVal UID As String) As CustomerBanks
+        Try
+            Dim d As DataSet
+            Dim cb As New CustomerBanks(data)
+            Dim strBase As String = "SELECT TOP 1 * FROM CustBanks WHERE UID = '" & rq(UID) & "'"
+            d = data.ExecuteDataset(data.GetConnectionString, strBase)
+            ' No matching UID returns Nothing rather than an empty object.
+            If d.Tables(0).Rows.Count = 0 Then Return Nothing
+            cb.strUID = d.Tables(0).Rows(0)("UID").ToString
+            cb.CustomerID = d.Tables(0).Rows(0)("CustomerID").ToString
+            cb.CompanyID = d.Tables(0).Rows(0)("CompanyID").ToString
+            cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
+            cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
+            cb.BankType = d.Tables(0).Rows(0)("Active")
+            cb.Memo = d.Tables(0).Rows(0)("Memo")
+            cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
+            cb.MakerID = d.Tables(0).Rows(0)("MakerID")
+            Return cb
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    Public Function GetCustomerBank(ByVal CustomerID As String, ByVal RoutingNumber As String, ByVal AccountNumber As String) As CustomerBanks
+        Try
+            Dim d As DataSet
+            Dim cb As New CustomerBanks(data)
+            ' The routing number is matched through Banks, and the customer must match too. An
+            ' account number held by another customer does not match.
+            Dim strBase As String = "SELECT TOP 1 * FROM CustBanks" & _
+                                    " INNER JOIN Banks ON CustBanks.BankID = Banks.BankID" & _
+                                    " INNER JOIN Customers ON Customers.CustomerID = CustBanks.CustomerID" & _
+                                    " WHERE Banks.RoutingNo = '" & rq(RoutingNumber) & "' AND CustBanks.AcctNo = '" & rq(AccountNumber) & "' AND Customers.CustomerID = '" & rq(CustomerID) & "'"
+            d = data.ExecuteDataset(data.GetConnectionString, strBase)
+            If d.Tables(0).Rows.Count = 0 Then Return Nothing
+            cb.strUID = d.Tables(0).Rows(0)("UID").ToString
+            cb.CustomerID = d.Tables(0).Rows(0)("CustomerID").ToString
+            cb.CompanyID = d.Tables(0).Rows(0)("CompanyID").ToString
+            cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
+            cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
+            cb.BankType = d.Tables(0).Rows(0)("Active")
+            cb.Memo = d.Tables(0).Rows(0)("Memo")
+            cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
+            cb.MakerID = d.Tables(0).Rows(0)("MakerID")
+            Return cb
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    Public Sub AddNew()
+        Try
+            AddNew(False)
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' With OverrideUID the UID already on this object is inserted. Otherwise a new GUID string is
+    ''' used.
+    ''' </summary>
+    Public Sub AddNew(ByVal OverrideUID As Boolean)
+        Try
+            Dim strUID As String
+            If OverrideUID = False Then
+                Dim gd As System.Guid
+                gd = System.Guid.NewGuid
+                strUID = gd.ToString
+            Else
+                strUID = Me.strUID
+            End If
+
+            Dim s As String
+            Dim b As Boolean
+            Dim d As New DataSet
+            ' Active is not written here. DummyMode goes in as a bare number, not a quoted string.
+            s = "INSERT INTO CustBanks (UID, CustomerID, CompanyID, BankID, AcctNo, DummyMode, Memo, MakerID) VALUES('" & rq(strUID) & "','" & rq(strCustomerID) & "','" & rq(strCompanyID) & "','" & rq(strBankID) & "','" & rq(strAcctNo) & "'," & bDummyMode & ",'" & rq(strMemo) & "','" & rq(MakerID) & "')"
+            b = data.ExecuteNonQuery(data.GetConnectionString, s)
+            ' ExecuteNonQuery reports failure by returning False, and the error is then raised
+            ' from LastDataError.
+            If b = False Then
+                Throw data.LastDataError.GetException
+            End If
+            ' The UID is stored only after the insert succeeds, so a failed insert leaves the
+            ' previous UID in place.
+            Me.strUID = strUID
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    Public Sub Update()
+        Try
+            Dim s As String
+            Dim b As Boolean
+            Dim d As New DataSet
+            ' Only AcctNo, Memo and MakerID change. CustomerID, CompanyID, BankID and the active
+            ' state stay as stored.
+            s = "UPDATE CustBanks SET AcctNo = '" & rq(strAcctNo) & "', Memo = '" & rq(strMemo) & "', MakerID = '" & rq(MakerID) & "' WHERE UID = '" & rq(strUID) & "'"
+            b = data.ExecuteNonQuery(data.GetConnectionString, s)
+            If b = False Then
+                Throw data.LastDataError.GetException
+            End If
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    Public Sub Delete()
+        Try
+            Delete(False)
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Without MakePermanent the row is kept and only marked inactive, so UnDelete can restore it.
+    ''' </summary>
+    Public Sub Delete(ByVal MakePermanent As Boolean)
+        Try
+            Dim b As Boolean
+            Dim s As String
+            If MakePermanent = True Then
+                s = "DELETE FROM CustBanks WHERE UID = '" & rq(strUID) & "'"
+            Else
+                s = "UPDATE CustBanks SET Active = 0 WHERE UID = '" & rq(strUID) & "'"
+            End If
+            b = data.ExecuteNonQuery(data.GetConnectionString, s)
+            If b = False Then
+                Throw data.LastDataError.GetException
+            End If
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' This reverses a soft delete only. It finds no row after a permanent delete.
+    ''' </summary>
+    Public Sub UnDelete()
+        Try
+            Dim b As Boolean
+            Dim s As String
+            s = "UPDATE CustBanks SET Active = 1 WHERE UID = '" & rq(strUID) & "'"
+            b = data.ExecuteNonQuery(data.GetConnectionString, s)
+            If b = False Then
+                Throw data.LastDataError.GetException
+            End If
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    Public Sub New(ByVal DataObject As PeldaLinHelper)
+        data = DataObject
+    End Sub
+
+    Public Enum OrderByTypes
+        None = 0
+        Customer = 1
+        Company = 2
+        Maker = 3
+        Bank = 4
+    End Enum
+    Public Enum Direction
+        Ascending = 1
+        Descending = 2
+    End Enum
+    ''' <summary>
+    ''' ActiveOnly and InactiveOnly equal the stored Active values 1 and 0. AllBanks (-1) means no
+    ''' Active filter.
+    ''' </summary>
+    Public Enum BankTypes
+        AllBanks = -1
+        InactiveOnly = 0
+        ActiveOnly = 1
+    End Enum
+
+End Class
