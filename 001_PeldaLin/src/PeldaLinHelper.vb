@@ -178,7 +178,8 @@ Public Class PeldaLinHelper
         Return ExecuteDataset(connstr, sql, DataSetName, 0, 0, "Default")
     End Function
 
-    Public Function ExecuteDataset(ByVal connstr As String, ByVal sql As String, ByVal DataSetName As String, ByVal StartRecord As Integer, ByVal MaxRecords As Integer, ByVal SourceTable As String) As DataSet
+    ''' <param name="Parameters">Name/value pairs of the query's parameters, such as "@ID", strID</param>
+    Public Function ExecuteDataset(ByVal connstr As String, ByVal sql As String, ByVal DataSetName As String, ByVal StartRecord As Integer, ByVal MaxRecords As Integer, ByVal SourceTable As String, ByVal ParamArray Parameters() As Object) As DataSet
         ' An exception from ConvertSQLSyntax is thrown before the Try, so it reaches the
         ' caller. It does not set LastDataError.
         sql = Me.ConvertSQLSyntax(sql)
@@ -210,7 +211,16 @@ Public Class PeldaLinHelper
 
         Dim oDataset As New DataSet(DataSetName)
         oAdapter.SelectCommand.CommandTimeout = intCommandTimeOut
+        For i As Integer = 0 To Parameters.Length - 2 Step 2
+            oAdapter.SelectCommand.Parameters.AddWithValue(Parameters(i), Parameters(i + 1))
+        Next
         Try
+            ' MySQL's text protocol escapes values with backslashes, which NO_BACKSLASH_ESCAPES
+            ' reads as plain text; a prepared statement sends them apart from the SQL.
+            If Parameters.Length > 0 And enumLoginInfo.DatabaseType = eDataBaseType.MYSQL Then
+                objConn.Open()
+                oAdapter.SelectCommand.Prepare()
+            End If
             ' StartRecord is zero-based and MaxRecords 0 means all remaining rows. StartRecord
             ' 20 with MaxRecords 10 gives rows 21 to 30. Skipped rows are still read from the
             ' server and discarded.
@@ -437,7 +447,7 @@ Public Class PeldaLinHelper
 
             ' The return value is only filled in after ExecuteNonQuery has completed, so read
             ' it after execution.
-            Dim returnObj As Object = objCmd.Parameters("@Return").Value
+            Dim returnObj As Object = objCmd.Parameters.Item("@Return").Value
             objConn.close()
 
             Return returnObj
@@ -491,6 +501,8 @@ Public Class PeldaLinHelper
             ' Open, so the command is complete before the connection opens.
             objCmd.Parameters.add(objPr)
             objConn.Open()
+            ' Sent as a prepared statement on MySQL, for the reason given in ExecuteDataset.
+            If enumLoginInfo.DatabaseType = eDataBaseType.MYSQL Then objCmd.Prepare()
             objCmd.CommandTimeout = intCommandTimeOut
             objCmd.ExecuteNonQuery()
             objCmd.Dispose()

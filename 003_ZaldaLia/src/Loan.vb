@@ -52,7 +52,7 @@ Public Class Loan
     Public Property Notes As String = ""
     Public Property Customer As Customer = Nothing
     Public Property CustomerEmployer As Employer = Nothing
-    Public Property CoApplicant As CoApplicant = Nothing
+    Public Property CoApplicant As Customer = Nothing
     Public Property CoApplicantEmployer As Employer = Nothing
     Public Property Bank As Bank = Nothing
     Public Property Vehicle As Vehicle = Nothing
@@ -627,8 +627,8 @@ Public Class Loan
                 lm.Customer = Customer.GetCustomer(ds.Tables(0).Rows(0)("CustomerUID").ToString())
                 Me.CustomerEmployer = New Employer(Me.data)
                 lm.CustomerEmployer = Me.CustomerEmployer.GetEmployer(ds.Tables(0).Rows(0)("CustomerEmployerUID").ToString())
-                CoApplicant = New CoApplicant(Me.data)
-                lm.CoApplicant = Me.CoApplicant.GetCoApplicant(ds.Tables(0).Rows(0)("CoApplicantUID").ToString())
+                CoApplicant = New Customer(Me.data)
+                lm.CoApplicant = Me.CoApplicant.GetCustomer(ds.Tables(0).Rows(0)("CoApplicantUID").ToString())
                 Me.CoApplicantEmployer = New Employer(Me.data)
                 lm.CoApplicantEmployer = Me.CoApplicantEmployer.GetEmployer(ds.Tables(0).Rows(0)("CoApplicantEmployerUID").ToString())
                 Bank = New Bank(Me.data)

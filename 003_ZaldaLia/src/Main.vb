@@ -17,9 +17,9 @@ Module Main
     Public Sub SetDatabaseTypeVariables(ByVal DatabaseVersion As eDataBaseType)
 
         Select Case DatabaseVersion
-            Case eDataBaseType.MSSQL, eDataBaseType.MSSQL2008
+            Case eDataBaseType.SQL2005, eDataBaseType.SQL2008
                 dateSelector = "GETDATE()"
-            Case eDataBaseType.MSSQL2000
+            Case eDataBaseType.SQL2K
                 dateSelector = "GETDATE()"
             Case eDataBaseType.MYSQL
                 dateSelector = "now()"
@@ -38,9 +38,9 @@ Module Main
     ''' <remarks></remarks>
     Public Function ConvertToDateTime(ByVal DatabaseVersion As eDataBaseType, ByVal dtDate As String) As String
         Select Case DatabaseVersion
-            Case eDataBaseType.MSSQL, eDataBaseType.MSSQL2008
+            Case eDataBaseType.SQL2005, eDataBaseType.SQL2008
                 Return CType(Convert.ToDateTime(dtDate), String)
-            Case eDataBaseType.MSSQL2000
+            Case eDataBaseType.SQL2K
                 Return CType(Convert.ToDateTime(dtDate), String)
             Case eDataBaseType.MYSQL
                 Dim dtVal As DateTime = Convert.ToDateTime(dtDate)
@@ -65,27 +65,27 @@ Module Main
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As String, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty, DataType, False)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty, DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As String, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty, DataType, ExactMatch)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty, DataType, ExactMatch)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, ExactMatch)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(eDataBaseType.MSSQL, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, ExactMatch)
     End Function
 
 #Region "Build statements as per database type"
