@@ -1,0 +1,41 @@
+Imports System.Globalization
+Imports PeldaLin
+
+' Every test shares one database, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The library's data helper on the MariaDB that scripts/db.sh started, read from the same settings.
+''' </summary>
+Public Module Db
+    Public Function Setting(ByVal name As String, ByVal defaultValue As String) As String
+        Dim value As String = Environment.GetEnvironmentVariable(name)
+        If String.IsNullOrEmpty(value) Then Return defaultValue
+        Return value
+    End Function
+
+    Public Function LoginInfo() As PeldaLinHelper.eLoginInfo
+        Dim info As New PeldaLinHelper.eLoginInfo
+        info.Server = "127.0.0.1"
+        info.ServerPort = CInt(Setting("ZALDALIA_DB_PORT", "3307"))
+        info.Database = Setting("ZALDALIA_DB_NAME", "zaldalia")
+        info.UserName = Setting("ZALDALIA_DB_USER", "zaldalia")
+        info.Password = Setting("ZALDALIA_DB_PASSWORD", "zaldalia")
+        info.DatabaseType = PeldaLinHelper.eDataBaseType.MYSQL
+        Return info
+    End Function
+
+    ''' <summary>
+    ''' A connected helper under en-US, with the named tables emptied.
+    ''' </summary>
+    Public Function Connect(ByVal ParamArray tables() As String) As PeldaLinHelper
+        CultureInfo.CurrentCulture = New CultureInfo("en-US")
+        Dim data As New PeldaLinHelper
+        data.LoginInfo = LoginInfo()
+        data.DataBaseType = PeldaLinHelper.eDataBaseType.MYSQL
+        For Each table As String In tables
+            If Not data.ExecuteNonQuery(data.GetConnectionString, "DELETE FROM " & table) Then Throw data.LastDataError.GetException
+        Next
+        Return data
+    End Function
+End Module
