@@ -159,9 +159,9 @@ Public Class OtherCharges
     Public Sub Update(ByVal OtherCharges As OtherCharges)
         Try
             Dim sql As String, success As Boolean
-            sql = "UPDATE OtherCharges SET TransactionID = '" & rq(strTransID) & "', ItemName = '" & rq(strItemName) & _
-                  "', ItemDescription = '" & rq(strItemDescription) & "', Quantity = " & intQuantity & ", PriceEa = " & dblPriceEach & _
-                  " WHERE UID = '" & rq(strUID) & "'"
+            sql = "UPDATE OtherCharges SET TransactionID = '" & rq(OtherCharges.strTransID) & "', ItemName = '" & rq(OtherCharges.strItemName) & _
+                  "', ItemDescription = '" & rq(OtherCharges.strItemDescription) & "', Quantity = " & OtherCharges.intQuantity & ", PriceEa = " & OtherCharges.dblPriceEach & _
+                  " WHERE UID = '" & rq(OtherCharges.strUID) & "'"
             success = data.ExecuteNonQuery(data.GetConnectionString(), sql)
             If Not success Then
                 Throw data.LastDataError.GetException
@@ -174,7 +174,7 @@ Public Class OtherCharges
     Public Sub Delete(ByVal OtherCharges As OtherCharges)
         Try
             Dim sql As String, success As Boolean
-            sql = "DELETE FROM OtherCharges WHERE UID = '" & rq(strUID) & "'"
+            sql = "DELETE FROM OtherCharges WHERE UID = '" & rq(OtherCharges.strUID) & "'"
             success = data.ExecuteNonQuery(data.GetConnectionString(), sql)
             If Not success Then
                 Throw data.LastDataError.GetException
