@@ -146,7 +146,7 @@ Public Class Drawer
             Dim dr As Drawer = Nothing
             ' Only open drawers match, across the whole day of DateOpened. When several match, the
             ' first row returned is used.
-            dsT = data.ExecuteDataset(data.GetConnectionString, "SELECT * FROM Drawer WHERE CurrentStatus = 1 AND DateOpened BETWEEN '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened & " 12:00:00 AM") & "' AND '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened & " 11:59:59 PM") & "' AND UserID = '" & rq(UserID) & "'")
+            dsT = data.ExecuteDataset(data.GetConnectionString, "SELECT * FROM Drawer WHERE CurrentStatus = 1 AND DateOpened BETWEEN '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened.Date & " 12:00:00 AM") & "' AND '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened.Date & " 11:59:59 PM") & "' AND UserID = '" & rq(UserID) & "'")
             If dsT.Tables(0).Rows.Count > 0 Then
                 Return GetDrawer(CStr(dsT.Tables(0).Rows(0).Item("UID")))
             Else
