@@ -829,7 +829,7 @@ Public Class Company
                 Case ActiveTypes.ActiveOnly
                     strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", 1, Main.DataType.oNumber)
                 Case ActiveTypes.InactiveOnly
-                    strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", 0, Main.DataType.oNumber)
+                    strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", "=0", Main.DataType.oString, True)
             End Select
             If strWhere <> "" Then
                 strSQL = "SELECT TOP " & TopN & " * FROM Company WHERE " & strWhere
@@ -946,7 +946,7 @@ Public Class Company
                 Case ActiveTypes.ActiveOnly
                     strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", 1, Main.DataType.oNumber)
                 Case ActiveTypes.InactiveOnly
-                    strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", 0, Main.DataType.oNumber)
+                    strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Active", "=0", Main.DataType.oString, True)
             End Select
             If strWhere <> "" Then
                 strSQL = "SELECT TOP " & TopN & " * FROM Company WHERE " & strWhere
