@@ -859,8 +859,8 @@ Public Class Company
             ' Nothing.
             ReDim arrResults(ds.Tables(0).Rows.Count - 1)
             For intCounter = 0 To ds.Tables(0).Rows.Count - 1
-                ' Each result shares this object's connection helper. CompanyType and DummyMode
-                ' are not read back, so results keep CompanyType 0 (CheckMaker) and DummyMode 0.
+                ' Each result shares this object's connection helper. DummyMode is not read
+                ' back, so results keep DummyMode 0.
                 arrResults(intCounter) = New Company(data)
                 arrResults(intCounter).strUID = ds.Tables(0).Rows(intCounter).Item("CompanyID")
                 arrResults(intCounter).CompanyName = ds.Tables(0).Rows(intCounter).Item("CompanyName")
@@ -895,6 +895,7 @@ Public Class Company
                 arrResults(intCounter).bActive = Convert.ToBoolean(ds.Tables(0).Rows(intCounter).Item("Active"))
                 arrResults(intCounter).dtLastUsed = CDate(ds.Tables(0).Rows(intCounter).Item("LastUsed"))
                 arrResults(intCounter).DefaultConductor = ds.Tables(0).Rows(intCounter).Item("DefaultConductor")
+                arrResults(intCounter).CompanyType = ds.Tables(0).Rows(intCounter).Item("CompanyType")
             Next
             Return arrResults
         Catch ex As Exception
@@ -969,8 +970,8 @@ Public Class Company
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
             ReDim arrResults(ds.Tables(0).Rows.Count - 1)
             ' Neither the image bytes nor the three image paths are copied to the results, even
-            ' though the query selects every column. CompanyType and DummyMode are not read
-            ' either, so results keep CompanyType 0 (CheckMaker) and DummyMode 0.
+            ' though the query selects every column. DummyMode is not read either, so results
+            ' keep DummyMode 0.
             For intCounter = 0 To ds.Tables(0).Rows.Count - 1
                 arrResults(intCounter) = New Company(data)
                 arrResults(intCounter).strUID = ds.Tables(0).Rows(intCounter).Item("CompanyID")
@@ -996,6 +997,7 @@ Public Class Company
                 arrResults(intCounter).bActive = Convert.ToBoolean(ds.Tables(0).Rows(intCounter).Item("Active"))
                 arrResults(intCounter).dtLastUsed = CDate(ds.Tables(0).Rows(intCounter).Item("LastUsed"))
                 arrResults(intCounter).DefaultConductor = ds.Tables(0).Rows(intCounter).Item("DefaultConductor")
+                arrResults(intCounter).CompanyType = ds.Tables(0).Rows(intCounter).Item("CompanyType")
             Next
             Return arrResults
         Catch ex As Exception
@@ -1080,6 +1082,7 @@ Public Class Company
             objCompany.bActive = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("Active"))
             objCompany.dtLastUsed = CDate(ds.Tables(0).Rows(0).Item("LastUsed"))
             objCompany.DefaultConductor = ds.Tables(0).Rows(0).Item("DefaultConductor")
+            objCompany.CompanyType = ds.Tables(0).Rows(0).Item("CompanyType")
             Return objCompany
         Catch ex As Exception
             Throw ex
@@ -1087,9 +1090,9 @@ Public Class Company
     End Function
 
     ''' <summary>
-    ''' Reads one record with a fixed column list that leaves out Picture, AddImage1, AddImage2 and
-    ''' CompanyType. The image arrays on the result stay Nothing, so its image properties return
-    ''' Nothing. The empty-UID and zero-row rules are the same as in GetCompany.
+    ''' Reads one record with a fixed column list that leaves out Picture, AddImage1 and AddImage2.
+    ''' The image arrays on the result stay Nothing, so its image properties return Nothing. The
+    ''' empty-UID and zero-row rules are the same as in GetCompany.
     ''' </summary>
     Public Function GetCompanyNoImages(ByVal strUID As String) As Company
         Try
@@ -1097,7 +1100,7 @@ Public Class Company
             Dim objCompany As New Company(data)
             Dim ds As System.Data.DataSet
             Dim strSQL, strFieldList As String
-            strFieldList = "CompanyID,CompanyName,Address1,Address2,City,State,Zip,Phone,Fax,Active,AcctNo,FeeTable,DummyMode,LastUsed,IDNo,IDType,DOB,SSN,Sex,IssuedBy,DLExpireDate,PicturePath,AddImage1Path,AddImage2Path,LastUsed,DefaultConductor"
+            strFieldList = "CompanyID,CompanyName,Address1,Address2,City,State,Zip,Phone,Fax,Active,AcctNo,FeeTable,DummyMode,LastUsed,IDNo,IDType,DOB,SSN,Sex,IssuedBy,DLExpireDate,PicturePath,AddImage1Path,AddImage2Path,LastUsed,DefaultConductor,CompanyType"
             strSQL = "SELECT TOP 1 " & strFieldList & " FROM Company WHERE CompanyID = '" & rq(strUID) & "'"
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
             If ds.Tables(0).Rows.Count = 0 Then Return Nothing
@@ -1124,6 +1127,7 @@ Public Class Company
             objCompany.bActive = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("Active"))
             objCompany.dtLastUsed = CDate(ds.Tables(0).Rows(0).Item("LastUsed"))
             objCompany.DefaultConductor = ds.Tables(0).Rows(0).Item("DefaultConductor")
+            objCompany.CompanyType = ds.Tables(0).Rows(0).Item("CompanyType")
             Return objCompany
         Catch ex As Exception
             Throw ex
@@ -1177,6 +1181,7 @@ Public Class Company
                 arrResults(intCounter).bActive = Convert.ToBoolean(ds.Tables(0).Rows(intCounter).Item("Active"))
                 arrResults(intCounter).dtLastUsed = CDate(ds.Tables(0).Rows(intCounter).Item("LastUsed"))
                 arrResults(intCounter).DefaultConductor = ds.Tables(0).Rows(intCounter).Item("DefaultConductor")
+                arrResults(intCounter).CompanyType = ds.Tables(0).Rows(intCounter).Item("CompanyType")
             Next
             Return arrResults
         Catch ex As Exception
