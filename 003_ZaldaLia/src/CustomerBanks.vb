@@ -161,7 +161,7 @@ Imports System.Security.Cryptography
                 Case BankTypes.ActiveOnly
                     strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", 1, DataType.oNumber)
                 Case BankTypes.InactiveOnly
-                    strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", 0, DataType.oNumber)
+                    strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", "=0", DataType.oString, True)
             End Select
 
             strOrderBy = ""
