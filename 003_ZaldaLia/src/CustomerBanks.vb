@@ -167,15 +167,13 @@ Imports System.Security.Cryptography
             strOrderBy = ""
             Select Case OrderBy
                 Case OrderByTypes.None
-                    ' Only this branch leaves out WHERE when no condition was built.
                     If strBase = "" Then
                         strBase = "SELECT TOP " & TopN & " * FROM CustBanks "
                     Else
                         strBase = "SELECT TOP " & TopN & " * FROM CustBanks WHERE " & strBase
                     End If
                 Case OrderByTypes.Customer
-                    ' The join variants always add WHERE, so at least one condition must be
-                    ' present. The default ActiveOnly filter supplies one.
+                    ' The join variants add WHERE; it is dropped below when no condition was built.
                     strBase = "SELECT TOP " & TopN & " CustBanks.UID, CustBanks.CustomerID, CustBanks.CompanyID, CustBanks.MakerID, CustBanks.BankID, CustBanks.AcctNo, CustBanks.Active, CustBanks.Memo, CustBanks.LastUsed, CustomerLast, CustomerFirst FROM CustBanks" & _
                               " INNER JOIN Customers ON Customers.CustomerID = CustBanks.CustomerID" & _
                               " WHERE " & strBase
@@ -198,6 +196,7 @@ Imports System.Security.Cryptography
                               " WHERE " & strBase
                     strOrderBy = "BankName"
             End Select
+            If strBase.EndsWith(" WHERE ") Then strBase = strBase.Substring(0, strBase.Length - 7)
             ' This cuts from one character before the last AND, which removes the trailing " AND"
             ' joiner left after the final condition.
             If strBase.IndexOf("AND") <> -1 Then
