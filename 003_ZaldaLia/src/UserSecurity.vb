@@ -119,8 +119,8 @@ Public Class UserSecurity
             Dim myID As String = System.Guid.NewGuid().ToString()
             Dim strSQL As String, intResult As Boolean
 
-            strSQL = "INSERT INTO Security (UserID, UserName, Password, AccessType, UserType, Reports, RFID)"
-            strSQL += " VALUES('" & myID & "','" & rq(strUserName) & "','" & rq(strPassword) & "'," & lngAccessType & "," & lngUserType & ",'" & rq(strReports) & "','" & rq(RFID) & "')"
+            strSQL = "INSERT INTO Security (UserID, SiteID, UserName, Password, AccessType, UserType, Reports, RFID)"
+            strSQL += " VALUES('" & myID & "','" & rq(strSiteID) & "','" & rq(strUserName) & "','" & rq(strPassword) & "'," & lngAccessType & "," & lngUserType & ",'" & rq(strReports) & "','" & rq(RFID) & "')"
 
             intResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
 
@@ -134,7 +134,7 @@ Public Class UserSecurity
         Try
             Dim strSQL As String, intResult As Boolean
 
-            strSQL = "UPDATE Security SET UserName = '" & rq(strUserName) & "', Password = '" & rq(strPassword) & "', AccessType = " & lngAccessType & ", UserType = " & lngUserType & ", Reports = '" & rq(strReports) & "', RFID = '" & rq(RFID) & "' WHERE UserID = '" & strUID & "'"
+            strSQL = "UPDATE Security SET SiteID = '" & rq(strSiteID) & "', UserName = '" & rq(strUserName) & "', Password = '" & rq(strPassword) & "', AccessType = " & lngAccessType & ", UserType = " & lngUserType & ", Reports = '" & rq(strReports) & "', RFID = '" & rq(RFID) & "' WHERE UserID = '" & strUID & "'"
             intResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
 
             If Not intResult Then Throw data.LastDataError.GetException()
