@@ -7,6 +7,10 @@ Public Class UserSecurityTests
         Return u
     End Function
 
+    Private Shared Function Fields(ByVal u As UserSecurity) As String
+        Return String.Join("|", u.SiteID, u.UserName, u.Password, u.AccessType, u.UserType, u.Reports, u.RFID)
+    End Function
+
     <Fact>
     Public Sub IsEmptyOnNoUsersAndOnSome()
         Dim data = Db.Connect("Security")
@@ -19,9 +23,7 @@ Public Class UserSecurityTests
     Public Sub AddAndGetById()
         Dim data = Db.Connect("Security")
         Dim u = New UserSecurity(data).GetUser(AddUser(data, "amy").UID)
-        Assert.Equal({"S1", "amy", "pw'amy", "R1,R2", "RF-amy"}, {u.SiteID, u.UserName, u.Password, u.Reports, u.RFID})
-        Assert.Equal(6L, u.AccessType)
-        Assert.Equal(UserSecurity.UserTypes.ReportUser, u.UserType)
+        Assert.Equal("S1|amy|pw'amy|6|ReportUser|R1,R2|RF-amy", Fields(u))
         Assert.Throws(Of ApplicationException)(Function() u.GetUser("missing"))
     End Sub
 
@@ -46,9 +48,8 @@ Public Class UserSecurityTests
         u.SiteID = "S9" : u.UserName = "amelia" : u.Password = "new" : u.AccessType = 9 : u.UserType = UserSecurity.UserTypes.User : u.Reports = "R3" : u.RFID = "TAG9"
         u.Update()
         Dim r = u.GetUserByRFID("TAG9")
-        Assert.Equal({u.UID, "S9", "amelia", "new", "R3"}, {r.UID, r.SiteID, r.UserName, r.Password, r.Reports})
-        Assert.Equal(9L, r.AccessType)
-        Assert.Equal(UserSecurity.UserTypes.User, r.UserType)
+        Assert.Equal(u.UID, r.UID)
+        Assert.Equal("S9|amelia|new|9|User|R3|TAG9", Fields(r))
         Assert.Throws(Of ApplicationException)(Function() u.GetUserByRFID("RF-amy"))
     End Sub
 
@@ -59,9 +60,7 @@ Public Class UserSecurityTests
         Dim names = Function(users As UserSecurity()) String.Join(",", users.Select(Function(x) x.UserName))
         Assert.Equal("bob,amy,abe", names(New UserSecurity(data).Find("UserName", UserSecurity.Direction.Descending)))
         Assert.Equal("abe,amy", names(New UserSecurity(data) With {.UserName = "a"}.Find("UserName")))
-        Dim found = New UserSecurity(data) With {.SiteID = "S2", .RFID = "RF-abe"}.Find()
-        Assert.Equal("abe", found.Single().UserName)
-        Assert.Equal({"S2", "pw'abe", "R1,R2"}, {found(0).SiteID, found(0).Password, found(0).Reports})
+        Assert.Equal("S2|abe|pw'abe|6|ReportUser|R1,R2|RF-abe", Fields(New UserSecurity(data) With {.SiteID = "S2", .RFID = "RF-abe"}.Find().Single()))
         Assert.Empty(New UserSecurity(data) With {.UserName = "zed"}.Find())
         Assert.Throws(Of ArgumentException)(Function() New UserSecurity(data).Find("UserName; DROP TABLE Security"))
     End Sub
