@@ -122,7 +122,7 @@ Public Class CustomerDocuments
             strSQL &= ")"
             strSQL &= " VALUES('" & strUID & "'"
             strSQL &= ",'" & Replace(Me.CustomerUID, "'", "''") & "'"
-            strSQL &= ",'" & Me.DateAdded & "'"
+            strSQL &= ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, Me.DateAdded) & "'"
             strSQL &= ",'" & Main.rq(Me.DocumentName) & "'"
             strSQL &= ",'" & Main.rq(Me.DocumentDescription) & "'"
             strSQL &= ",'" & Main.rq(Me.DocumentType) & "'"
@@ -149,7 +149,7 @@ Public Class CustomerDocuments
             Dim strSQL As String = ""
 
             strSQL = "UPDATE CustomerDocuments SET CustomerUID = '" & Replace(Me.CustomerUID, "'", "''") & "'"
-            strSQL &= ",DateAdded = '" & Me.DateAdded & "'"
+            strSQL &= ",DateAdded = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, Me.DateAdded) & "'"
             strSQL &= ",DocumentName = '" & Main.rq(Me.DocumentName) & "'"
             strSQL &= ",DocumentDescription = '" & Main.rq(Me.DocumentDescription) & "'"
             strSQL &= ",DocumentType = '" & Main.rq(Me.DocumentType) & "'"
@@ -380,7 +380,7 @@ Public Class CustomerNotes
             Dim bSuccess As Boolean
             Dim strSQL As String = ""
 
-            strSQL = "UPDATE CustomerNotes SET NoteDate = '" & Me.dtNoteDate & "', "
+            strSQL = "UPDATE CustomerNotes SET NoteDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, Me.dtNoteDate) & "', "
             strSQL &= "Note = '" & Main.rq(Me.strNote) & "' "
             strSQL &= "WHERE UID = '" & Me.strUID & "'"
 
