@@ -785,7 +785,7 @@ Imports PeldaLin
     End Function
 
     Public Function Find(ByVal OrderBy As String, ByVal Direction As Direction) As Customer()
-        Return Find(OrderBy, Direction.Ascending, False)
+        Return Find(OrderBy, Direction, False)
     End Function
 
     Public Function Find(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean) As Customer()
@@ -899,7 +899,7 @@ Imports PeldaLin
     End Function
 
     Public Function FindWithPaging(ByVal OrderBy As String, ByVal Direction As Direction) As Customer()
-        Return FindWithPaging(OrderBy, Direction.Ascending, False)
+        Return FindWithPaging(OrderBy, Direction, False)
     End Function
 
     Public Function FindWithPaging(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean) As Customer()
@@ -995,7 +995,7 @@ Imports PeldaLin
     End Function
 
     Public Function FindNoImages(ByVal OrderBy As String, ByVal Direction As Direction) As Customer()
-        Return FindNoImages(OrderBy, Direction.Ascending, False)
+        Return FindNoImages(OrderBy, Direction, False)
     End Function
 
     Public Function FindNoImages(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean) As Customer()
@@ -1089,7 +1089,7 @@ Imports PeldaLin
     End Function
 
     Public Function FindNoImagesWithPaging(ByVal OrderBy As String, ByVal Direction As Direction) As Customer()
-        Return FindNoImagesWithPaging(OrderBy, Direction.Ascending, False)
+        Return FindNoImagesWithPaging(OrderBy, Direction, False)
     End Function
 
     Public Function FindNoImagesWithPaging(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean) As Customer()
@@ -1097,7 +1097,7 @@ Imports PeldaLin
     End Function
 
     Public Function FindNoImagesWithPaging(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean, ByVal PageNumber As Integer) As Customer()
-        Return FindNoImagesWithPaging("", Direction.Ascending, False, PageNumber, 100)
+        Return FindNoImagesWithPaging(OrderBy, Direction, IncludeInactive, PageNumber, 100)
     End Function
 
     Public Function FindNoImagesWithPaging(ByVal OrderBy As String, ByVal Direction As Direction, ByVal IncludeInactive As Boolean, ByVal PageNumber As Integer, ByVal RecordsPerPage As Integer) As Customer()
