@@ -966,9 +966,9 @@ Imports PeldaLin
             Dim PreviousRecords As Integer = ((PageNumber - 1) * RecordsPerPage)
             Dim NextRecords As Integer = ((PageNumber * RecordsPerPage) + 1)
             If strsql <> "" Then
-                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, * FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             Else
-                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, * FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             End If
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString(), strsql)
             ReDim ColCustomers(ds.Tables(0).Rows.Count - 1)
@@ -1149,9 +1149,9 @@ Imports PeldaLin
             Dim PreviousRecords As Integer = ((PageNumber - 1) * RecordsPerPage)
             Dim NextRecords As Integer = ((PageNumber * RecordsPerPage) + 1)
             If strsql <> "" Then
-                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, * FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             Else
-                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, * FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             End If
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString(), strsql)
             ReDim ColCustomers(ds.Tables(0).Rows.Count - 1)
