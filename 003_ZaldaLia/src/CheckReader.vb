@@ -980,7 +980,7 @@ Public Class CheckReader
             intReturn = MTMICRProcessCheck(strDeviceName, strOptions, strDocInfo, intDocInfo)
             SetLastError(intReturn)
             intResultSize = 1024
-            strResult = ""
+            strResult = StrDup(intResultSize, Chr(0))
             If intReturn = 0 Then
                 'Get Return Code
                 intReturn = MTMICRGetValue(strDocInfo, "CommandStatus", "ReturnCode", strResult, intResultSize)
