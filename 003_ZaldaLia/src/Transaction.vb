@@ -137,15 +137,15 @@ Public Class Transaction
             SQL &= ")"
             SQL &= " VALUES('" & rq(strNewUID) & "'"
             SQL &= ",'" & rq(strLocationID) & "'"
-            SQL &= ",'" & rq(Customer.UID) & "'"
-            SQL &= ",'" & rq(oCustomerBanks.UID) & "'"
-            SQL &= ",'" & rq(Company.UID) & "'"
+            SQL &= ",'" & rq(Customer?.UID) & "'"
+            SQL &= ",'" & rq(oCustomerBanks?.UID) & "'"
+            SQL &= ",'" & rq(Company?.UID) & "'"
             If IsNothing(Maker) = False Then
                 SQL &= ",'" & rq(Maker.UID) & "'"
             Else
                 SQL &= ",''"
             End If
-            SQL &= ",'" & rq(Check.UID) & "'"
+            SQL &= ",'" & rq(Check?.UID) & "'"
             SQL &= ",'" & rq(strUserName) & "'"
             SQL &= ",0"
             SQL &= ",'" & rq(strDrawerID) & "'"
@@ -178,12 +178,12 @@ Public Class Transaction
             Dim SQL As String = ""
 
             If IsNothing(Maker) = False Then
-                SQL = "UPDATE Transactions SET CustomerID = '" & rq(Customer.UID) & _
+                SQL = "UPDATE Transactions SET CustomerID = '" & rq(Customer?.UID) & _
                     "', LocationID = '" & rq(strLocationID) & _
-                    "', BankID = '" & rq(oCustomerBanks.UID) & _
-                    "', CompanyID = '" & rq(Company.UID) & _
+                    "', BankID = '" & rq(oCustomerBanks?.UID) & _
+                    "', CompanyID = '" & rq(Company?.UID) & _
                     "', MakerID = '" & rq(Maker.UID) & _
-                    "', CheckID = '" & rq(Check.UID) & _
+                    "', CheckID = '" & rq(Check?.UID) & _
                     "', UserName = '" & rq(strUserName) & _
                     "', CurrentStatus = " & intCurrentStatus & _
                     ", DrawerID = '" & rq(strDrawerID) & _
@@ -197,12 +197,12 @@ Public Class Transaction
                     ", Conductor = '" & rq(strConductor) & _
                     "' WHERE TransID = '" & rq(strUID) & "'"
             Else
-                SQL = "UPDATE Transactions SET CustomerID = '" & rq(Customer.UID) & _
+                SQL = "UPDATE Transactions SET CustomerID = '" & rq(Customer?.UID) & _
                     "', LocationID = '" & rq(strLocationID) & _
-                    "', BankID = '" & rq(oCustomerBanks.UID) & _
-                    "', CompanyID = '" & rq(Company.UID) & _
+                    "', BankID = '" & rq(oCustomerBanks?.UID) & _
+                    "', CompanyID = '" & rq(Company?.UID) & _
                     "', MakerID = '" & "" & _
-                    "', CheckID = '" & rq(Check.UID) & _
+                    "', CheckID = '" & rq(Check?.UID) & _
                     "', UserName = '" & rq(strUserName) & _
                     "', CurrentStatus = " & intCurrentStatus & _
                     ", DrawerID = '" & rq(strDrawerID) & _
@@ -294,7 +294,7 @@ Public Class Transaction
             End If
 
             If oMaker Is Nothing = False Then
-                makerJoin = " INNER JOIN Company AS Maker ON Company.CompanyID = Transactions.MakerID"
+                makerJoin = " INNER JOIN Company AS Maker ON Maker.CompanyID = Transactions.MakerID"
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.CompanyName", oMaker.CompanyName, DataType.oString)
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.Address1", oMaker.Address1, DataType.oString)
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.Address2", oMaker.Address2, DataType.oString)
@@ -337,6 +337,8 @@ Public Class Transaction
 
                 If BankSQL = "" Then
                     BankJoin = ""
+                Else
+                    CustbanksJoin = " INNER JOIN CustBanks ON CustBanks.UID = Transactions.BankID"
                 End If
             End If
 
@@ -376,14 +378,12 @@ Public Class Transaction
             CheckSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Transactions.LocationID", strLocationID, DataType.oString)
             CheckSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Transactions.TransactionNo", intTransactionNo, DataType.oNumber)
 
-            SQL = CustomerJoin & CompanyJoin & CustbanksJoin & BankJoin & CheckJoin
-            If (CustomerSQL & CompanySQL & BankSQL & CheckSQL & CustbanksSQL) <> "" Then
-                SQL = SQL & " WHERE " & CustomerSQL & CompanySQL & BankSQL & CheckSQL & CustbanksSQL
+            SQL = CustomerJoin & CompanyJoin & makerJoin & CustbanksJoin & BankJoin & CheckJoin
+            If (CustomerSQL & CompanySQL & makerSQL & BankSQL & CheckSQL & CustbanksSQL) <> "" Then
+                SQL = SQL & " WHERE " & CustomerSQL & CompanySQL & makerSQL & BankSQL & CheckSQL & CustbanksSQL
             End If
 
-            If SQL <> "" Then
-                SQL = "SELECT * FROM Transactions " & SQL
-            End If
+            SQL = "SELECT * FROM Transactions " & SQL
 
             'Hack to remove the "AND" if not needed
             If SQL.IndexOf("AND") <> -1 Then
@@ -436,9 +436,9 @@ Public Class Transaction
                 Transaction(intLoop).CustomerBanks = Me.CustomerBanks.GetCustomerBank(dsData.Tables(0).Rows(intLoop)("BankID"))
                 lstartTime = DebugPrint("debug.log", "End ZaldaLia.CustomerBanks.GetCustomerBank: " & dsData.Tables(0).Rows(intLoop)("BankID"), lstartTime, Now.Ticks)
 
-                lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks.BankID, lstartTime, Now.Ticks)
-                Transaction(intLoop).Bank = Me.Bank.GetBank(Transaction(intLoop).CustomerBanks.BankID)
-                lstartTime = DebugPrint("debug.log", "End ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks.BankID, lstartTime, Now.Ticks)
+                lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks?.BankID, lstartTime, Now.Ticks)
+                Transaction(intLoop).Bank = Me.Bank.GetBank(Transaction(intLoop).CustomerBanks?.BankID)
+                lstartTime = DebugPrint("debug.log", "End ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks?.BankID, lstartTime, Now.Ticks)
 
                 lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Check.GetCheck: " & dsData.Tables(0).Rows(intLoop)("CheckID"), lstartTime, Now.Ticks)
                 Transaction(intLoop).Check = Me.Check.GetCheck(dsData.Tables(0).Rows(intLoop)("CheckID"))
@@ -535,7 +535,7 @@ Public Class Transaction
             End If
 
             If oMaker Is Nothing = False Then
-                makerJoin = " INNER JOIN Company AS Maker ON Company.CompanyID = Transactions.MakerID"
+                makerJoin = " INNER JOIN Company AS Maker ON Maker.CompanyID = Transactions.MakerID"
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.CompanyName", oMaker.CompanyName, DataType.oString)
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.Address1", oMaker.Address1, DataType.oString)
                 makerSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Maker.Address2", oMaker.Address2, DataType.oString)
@@ -578,6 +578,8 @@ Public Class Transaction
 
                 If BankSQL = "" Then
                     BankJoin = ""
+                Else
+                    CustbanksJoin = " INNER JOIN CustBanks ON CustBanks.UID = Transactions.BankID"
                 End If
             End If
 
@@ -617,14 +619,12 @@ Public Class Transaction
             CheckSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Transactions.LocationID", strLocationID, DataType.oString)
             CheckSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "Transactions.TransactionNo", intTransactionNo, DataType.oNumber)
 
-            SQL = CustomerJoin & CompanyJoin & CustbanksJoin & BankJoin & CheckJoin
-            If (CustomerSQL & CompanySQL & BankSQL & CheckSQL & CustbanksSQL) <> "" Then
-                SQL = SQL & " WHERE " & CustomerSQL & CompanySQL & BankSQL & CheckSQL & CustbanksSQL
+            SQL = CustomerJoin & CompanyJoin & makerJoin & CustbanksJoin & BankJoin & CheckJoin
+            If (CustomerSQL & CompanySQL & makerSQL & BankSQL & CheckSQL & CustbanksSQL) <> "" Then
+                SQL = SQL & " WHERE " & CustomerSQL & CompanySQL & makerSQL & BankSQL & CheckSQL & CustbanksSQL
             End If
 
-            If SQL <> "" Then
-                SQL = "SELECT * FROM Transactions " & SQL
-            End If
+            SQL = "SELECT * FROM Transactions " & SQL
 
             'Hack to remove the "AND" if not needed
             If SQL.IndexOf("AND") <> -1 Then
@@ -677,9 +677,9 @@ Public Class Transaction
                 Transaction(intLoop).CustomerBanks = Me.CustomerBanks.GetCustomerBank(dsData.Tables(0).Rows(intLoop)("BankID"))
                 lstartTime = DebugPrint("debug.log", "End ZaldaLia.CustomerBanks.GetCustomerBank: " & dsData.Tables(0).Rows(intLoop)("BankID"), lstartTime, Now.Ticks)
 
-                lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks.BankID, lstartTime, Now.Ticks)
-                Transaction(intLoop).Bank = Me.Bank.GetBank(Transaction(intLoop).CustomerBanks.BankID)
-                lstartTime = DebugPrint("debug.log", "End ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks.BankID, lstartTime, Now.Ticks)
+                lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks?.BankID, lstartTime, Now.Ticks)
+                Transaction(intLoop).Bank = Me.Bank.GetBank(Transaction(intLoop).CustomerBanks?.BankID)
+                lstartTime = DebugPrint("debug.log", "End ZaldaLia.Bank.GetBank: " & Transaction(intLoop).CustomerBanks?.BankID, lstartTime, Now.Ticks)
 
                 lstartTime = DebugPrint("debug.log", "Begin ZaldaLia.Check.GetCheckNoImages: " & dsData.Tables(0).Rows(intLoop)("CheckID"), lstartTime, Now.Ticks)
                 Transaction(intLoop).Check = Me.Check.GetCheckNoImages(dsData.Tables(0).Rows(intLoop)("CheckID"))
@@ -816,7 +816,7 @@ Public Class Transaction
             Transaction.Customer = Me.Customer.GetCustomerNoImages(dsData.Tables(0).Rows(0)("CustomerID"))
             Transaction.Company = Me.Company.GetCompany(dsData.Tables(0).Rows(0)("CompanyID"))
             Transaction.Maker = Maker.GetCompany(dsData.Tables(0).Rows(0)("MakerID"))
-            Transaction.Bank = Me.Bank.GetBank(custBank.BankID)
+            Transaction.Bank = Me.Bank.GetBank(custBank?.BankID)
             Transaction.CustomerBanks = custBank
             Transaction.Check = Me.Check.GetCheckNoImages(dsData.Tables(0).Rows(0)("CheckID"))
 
