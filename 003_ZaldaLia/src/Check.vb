@@ -549,6 +549,8 @@ Public Class Check
             strQuery &= ", CheckImageS2Path"
             strQuery &= ", BadCheckImageS1Path"
             strQuery &= ", BadCheckImageS2Path"
+            strQuery &= ", AddImage1Path"
+            strQuery &= ", AddImage2Path"
             strQuery &= ", CheckDate"
             strQuery &= ")"
 
@@ -570,6 +572,8 @@ Public Class Check
             strQuery &= ",'" & rq(Me.CheckImageS2Path) & "'"
             strQuery &= ",'" & rq(Me.BadCheckImageS1Path) & "'"
             strQuery &= ",'" & rq(Me.BadCheckImageS2Path) & "'"
+            strQuery &= ",'" & rq(Me.AdditionalImage1Path) & "'"
+            strQuery &= ",'" & rq(Me.AdditionalImage2Path) & "'"
             strQuery &= ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, CStr(Me.CheckDate)) & "'"
             strQuery &= ")"
 
@@ -610,6 +614,8 @@ Public Class Check
             strQuery &= "CheckImageS2Path = '" & rq(Me.CheckImageS2Path) & "', "
             strQuery &= "BadCheckImageS1Path = '" & rq(Me.BadCheckImageS1Path) & "', "
             strQuery &= "BadCheckImageS2Path = '" & rq(Me.BadCheckImageS2Path) & "', "
+            strQuery &= "AddImage1Path = '" & rq(Me.AdditionalImage1Path) & "', "
+            strQuery &= "AddImage2Path = '" & rq(Me.AdditionalImage2Path) & "', "
             strQuery &= "CheckDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, CStr(Me.CheckDate)) & "' "
             strQuery &= "WHERE CheckID = '" & rq(strUID) & "'"
 
@@ -663,7 +669,7 @@ Public Class Check
             strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "FeeCharged", Me.strFeeCharged, Main.DataType.oString)
             strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "FeeExpected", Me.strFeeExpected, Main.DataType.oString)
             strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "TransactionNo", Me.intTransactionNo, Main.DataType.oNumber)
-            strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CheckDate", Me.dtTransDate, Main.DataType.oDateTime)
+            strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CheckDate", Me.CheckDate, Main.DataType.oDateTime)
 
             If strSQL <> "" Then
                 strSQL = "SELECT TOP " & CStr(TopN) & " * FROM Checks INNER JOIN Transactions ON Transactions.TransID = Checks.TransID WHERE " & strSQL
