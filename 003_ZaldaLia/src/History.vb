@@ -58,7 +58,10 @@ Imports PeldaLin
             Dim chk As Check()
             Dim ds As DataSet
 
-            strSQL = ""
+            strSQL = "SELECT Transactions.CustomerID, Transactions.CompanyID, Transactions.CheckID, Transactions.UserName, COALESCE(CustBanks.BankID, '') AS BankID" & _
+                " FROM Transactions LEFT JOIN CustBanks ON CustBanks.UID = Transactions.BankID" & _
+                " WHERE Transactions.CustomerID = @CustomerID OR Transactions.CompanyID = @CompanyID OR CustBanks.BankID = @BankID" & _
+                " ORDER BY Transactions.TransDate, Transactions.TransactionNo"
             Trans = New Transaction() {}
             Cust = New Customer() {}
             Comp = New Company() {}
@@ -66,8 +69,9 @@ Imports PeldaLin
             chk = New Check() {}
 
             strUID = ""
-            ds = data.ExecuteDataset(data.GetConnectionString(), strSQL)
-            ReDim banks(ds.Tables(0).Rows.Count - 1)
+            ' An id that is not held is sent as NULL, which matches no row.
+            ds = data.ExecuteDataset(data.GetConnectionString(), strSQL, "DefaultDataSetName", 0, 0, "Default", "@CustomerID", oCustomer?.UID, "@CompanyID", oCompany?.UID, "@BankID", oBank?.BankID)
+            ReDim Trans(ds.Tables(0).Rows.Count - 1), Cust(ds.Tables(0).Rows.Count - 1), Comp(ds.Tables(0).Rows.Count - 1), banks(ds.Tables(0).Rows.Count - 1), chk(ds.Tables(0).Rows.Count - 1)
             For c = 0 To ds.Tables(0).Rows.Count - 1
                 Trans(c) = New Transaction(data)
                 Cust(c) = New Customer(data)
@@ -75,11 +79,14 @@ Imports PeldaLin
                 banks(c) = New Bank(data)
                 chk(c) = New Check(data)
                 banks(c) = banks(c).GetBank(ds.Tables(0).Rows(c)("BankID"))
-                Cust(c) = Cust(c).GetCustomer(ds.Tables(0).Rows(c)("BankID"))
-                Comp(c) = Comp(c).GetCompany(ds.Tables(0).Rows(c)("BankID"))
-                banks(c) = banks(c).GetBank(ds.Tables(0).Rows(c)("BankID"))
-                chk(c) = chk(c).GetCheck(ds.Tables(0).Rows(c)("BankID"))
+                Cust(c) = Cust(c).GetCustomer(ds.Tables(0).Rows(c)("CustomerID"))
+                Comp(c) = Comp(c).GetCompany(ds.Tables(0).Rows(c)("CompanyID"))
+                chk(c) = chk(c).GetCheck(ds.Tables(0).Rows(c)("CheckID"))
                 Trans(c).UserName = ds.Tables(0).Rows(c)("UserName")
+                Trans(c).Customer = Cust(c)
+                Trans(c).Company = Comp(c)
+                Trans(c).Bank = banks(c)
+                Trans(c).Check = chk(c)
             Next
 
             Find = Trans
