@@ -63,8 +63,6 @@ Public Class CheckTests
     <Fact>
     Public Sub FindJoinedToItsTransactionByNumberAmountDatesSortAndTop()
         Dim data As PeldaLinHelper = Db.Connect(TransactionTests.Tables)
-        ' The code takes an unset Date to read "12:00:00 AM", as on Windows; ICU 72 puts U+202F before AM.
-        Globalization.CultureInfo.CurrentCulture.DateTimeFormat.LongTimePattern = "h:mm:ss tt"
         For i As Integer = 1 To 3
             Dim c As Check = TransactionTests.NewCheck(data, 1000 + i, 100 * i)
             If i = 3 Then
