@@ -133,7 +133,7 @@ Public Class Employer
             sSQL = sSQL & ",'" & rq(OfficeFax) & "'"
             sSQL = sSQL & ",'" & rq(Email) & "'"
             sSQL = sSQL & ",'" & rq(Website) & "'"
-            sSQL = sSQL & ",'" & rq(StartDate) & "'"
+            sSQL = sSQL & ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, StartDate) & "'"
             sSQL = sSQL & ",'" & rq(Position) & "'"
             sSQL = sSQL & ",'" & rq(Supervisor) & "'"
             sSQL = sSQL & "," & Income & ""

@@ -1,0 +1,53 @@
+Imports ZaldaLia
+
+Public Class EmployerTests
+    Private Shared Function AddEmployer(ByVal data As PeldaLin.PeldaLinHelper, ByVal name As String, ByVal city As String) As Employer
+        Dim e As New Employer(data) With {.ReferenceUID = "C1", .CompanyName = name, .City = city, .OfficePhone = "555-0100", .Website = "www.x.com", .StartDate = New Date(2020, 3, 15), .Income = 1234.5, .Notes = "day shift"}
+        e.AddNew()
+        Return e
+    End Function
+
+    <Fact>
+    Public Sub AddWithStartDateThenUpdate()
+        Dim data = Db.Connect("Employers")
+        Dim e = AddEmployer(data, "Acme", "Austin")
+        Dim got = e.GetEmployer(e.UID)
+        Assert.Equal(New Object() {"Acme", "Austin", "555-0100", "www.x.com", #3/15/2020#, 1234.5, "day shift", True},
+                     New Object() {got.CompanyName, got.City, got.OfficePhone, got.Website, got.StartDate, got.Income, got.Notes, got.Active})
+        got.City = "Dallas"
+        got.StartDate = New Date(2021, 7, 1)
+        got.Update()
+        got = e.GetEmployer(e.UID)
+        Assert.Equal(New Object() {"Dallas", #7/1/2021#}, New Object() {got.City, got.StartDate})
+        Assert.Null(e.GetEmployer("no-such-uid"))
+    End Sub
+
+    <Fact>
+    Public Sub FindFiltersSortsAndChecksSortColumns()
+        Dim data = Db.Connect("Employers")
+        AddEmployer(data, "Bravo", "Austin")
+        AddEmployer(data, "Alpha", "Austin")
+        AddEmployer(data, "Charlie", "Dallas")
+        Dim probe As New Employer(data) With {.City = "Aus"}
+        Assert.Equal({"Bravo", "Alpha"}, probe.Find("CompanyName", Employer.Direction.Descending).Select(Function(x) x.CompanyName))
+        Assert.Equal({"Alpha"}, probe.Find(" [CompanyName], City", Employer.Direction.Ascending, False, 1).Select(Function(x) x.CompanyName))
+        Assert.Equal(3, New Employer(data).Find(0).Length)
+        Assert.Throws(Of ArgumentException)(Function() probe.Find("CompanyName DESC"))
+        Assert.Throws(Of ArgumentException)(Function() probe.Find("Nope"))
+        Assert.Throws(Of ArgumentException)(Function() probe.Find("City,"))
+    End Sub
+
+    <Fact>
+    Public Sub SoftDeleteUndeleteAndHardDelete()
+        Dim data = Db.Connect("Employers")
+        Dim e = AddEmployer(data, "Acme", "Austin")
+        e.Delete()
+        Assert.Empty(New Employer(data).Find())
+        Assert.Single(New Employer(data).Find("", Employer.Direction.Ascending, True))
+        Assert.False(e.GetEmployer(e.UID).Active)
+        e.UnDelete()
+        Assert.True(e.GetEmployer(e.UID).Active)
+        e.Delete(True)
+        Assert.Null(e.GetEmployer(e.UID))
+    End Sub
+End Class
