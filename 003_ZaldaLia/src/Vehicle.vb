@@ -171,11 +171,11 @@ Public Class Vehicle
             Dim NullImg As Boolean
             If Not IsNothing(binPicArray) Then
                 If binPicArray.Length > 0 Then
-                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicle SET TitleImageS1 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binPicArray)
+                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicles SET TitleImageS1 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binPicArray)
                     If Not StoreImg Then Throw data.LastDataError.GetException
                 End If
             Else
-                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicle SET TitleImageS1 = '' WHERE UID = '" & UID & "'")
+                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicles SET TitleImageS1 = '' WHERE UID = '" & UID & "'")
                 If Not NullImg Then Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -189,11 +189,11 @@ Public Class Vehicle
             Dim NullImg As Boolean
             If Not IsNothing(binPicArray2) Then
                 If binPicArray2.Length > 0 Then
-                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicle SET TitleImageS2 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binPicArray2)
+                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicles SET TitleImageS2 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binPicArray2)
                     If Not StoreImg Then Throw data.LastDataError.GetException
                 End If
             Else
-                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicle SET TitleImageS2 = '' WHERE UID = '" & UID & "'")
+                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicles SET TitleImageS2 = '' WHERE UID = '" & UID & "'")
                 If Not NullImg Then Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -207,11 +207,11 @@ Public Class Vehicle
             Dim NullImg As Boolean
             If Not IsNothing(binAddImageArray) Then
                 If binAddImageArray.Length > 0 Then
-                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicle SET AddImage1 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binAddImageArray)
+                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicles SET AddImage1 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binAddImageArray)
                     If Not StoreImg Then Throw data.LastDataError.GetException
                 End If
             Else
-                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicle SET AddImage1 = '' WHERE UID = '" & UID & "'")
+                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicles SET AddImage1 = '' WHERE UID = '" & UID & "'")
                 If Not NullImg Then Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -225,11 +225,11 @@ Public Class Vehicle
             Dim NullImg As Boolean
             If Not IsNothing(binAddImageArray2) Then
                 If binAddImageArray2.Length > 0 Then
-                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicle SET AddImage2 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binAddImageArray2)
+                    StoreImg = data.ExecuteBinaryInsert(data.GetConnectionString, "UPDATE Vehicles SET AddImage2 = @PICTURE WHERE UID = '" & UID & "'", "@PICTURE", binAddImageArray2)
                     If Not StoreImg Then Throw data.LastDataError.GetException
                 End If
             Else
-                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicle SET AddImage2 = '' WHERE UID = '" & UID & "'")
+                NullImg = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Vehicles SET AddImage2 = '' WHERE UID = '" & UID & "'")
                 If Not NullImg Then Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -407,7 +407,8 @@ Public Class Vehicle
             item.Features = ds.Tables(0).Rows(0)("Features").ToString
             item.TagNumber = ds.Tables(0).Rows(0)("TagNumber").ToString
             item.Notes = ds.Tables(0).Rows(0)("Notes").ToString
-            item.binPicArray = ds.Tables(0).Rows(0)("TitleImage")
+            item.binPicArray = ds.Tables(0).Rows(0)("TitleImageS1")
+            item.binPicArray2 = ds.Tables(0).Rows(0)("TitleImageS2")
             item.binAddImageArray = ds.Tables(0).Rows(0)("AddImage1")
             item.binAddImageArray2 = ds.Tables(0).Rows(0)("AddImage2")
             item.AdditionalImage1Path = ds.Tables(0).Rows(0)("AddImage1Path")

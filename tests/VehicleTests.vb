@@ -1,0 +1,77 @@
+Imports ZaldaLia
+
+Public Class VehicleTests
+    Friend Shared Function Picture(ByVal size As Integer, ByVal colour As Color) As Bitmap
+        Dim b As New Bitmap(size, size)
+        Using g = Graphics.FromImage(b)
+            g.Clear(colour)
+        End Using
+        Return b
+    End Function
+
+    Friend Shared Function Widths(ParamArray images() As Image) As Object()
+        Return images.Select(Function(i) If(i Is Nothing, CObj(Nothing), i.Width)).ToArray()
+    End Function
+
+    Friend Shared Function AddVehicle(ByVal data As PeldaLin.PeldaLinHelper, ByVal vin As String, ByVal make As String, ByVal year As String) As Vehicle
+        Dim v As New Vehicle(data) With {.VIN = vin, .Make = make, .Model = "Civic", .Year = year, .ExteriorColor = "Red", .Mileage = "42000", .TagNumber = "ABC123", .Notes = "clean"}
+        v.TitleImageS1 = Picture(8, Color.Red)
+        v.TitleImageS2 = Picture(9, Color.Green)
+        v.AdditionalImage1 = Picture(10, Color.Blue)
+        v.AdditionalImage2 = Picture(11, Color.Black)
+        v.AddNew()
+        Return v
+    End Function
+
+    <Fact>
+    Public Sub AddWithTitleAndAdditionalImages()
+        Dim data = Db.Connect("Vehicles")
+        Dim v = AddVehicle(data, "1HGCM82633A004352", "Honda", "2019")
+        Dim got = v.GetVehicle(v.UID)
+        Assert.Equal(New Object() {"1HGCM82633A004352", "Honda", "Civic", "2019", "Red", "42000", "ABC123", "clean", True},
+                     New Object() {got.VIN, got.Make, got.Model, got.Year, got.ExteriorColor, got.Mileage, got.TagNumber, got.Notes, got.Active})
+        Assert.Equal(New Object() {8, 9, 10, 11}, Widths(got.TitleImageS1, got.TitleImageS2, got.AdditionalImage1, got.AdditionalImage2))
+        Assert.Null(v.GetVehicle("no-such-uid"))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFieldsAndImages()
+        Dim data = Db.Connect("Vehicles")
+        Dim v = AddVehicle(data, "VIN1", "Honda", "2019")
+        Dim got = v.GetVehicle(v.UID)
+        got.Mileage = "50000"
+        got.TitleImageS1 = Picture(16, Color.White)
+        got.AdditionalImage2 = Nothing
+        got.Update()
+        got = v.GetVehicle(v.UID)
+        Assert.Equal("50000", got.Mileage)
+        Assert.Equal(New Object() {16, 9, 10, Nothing}, Widths(got.TitleImageS1, got.TitleImageS2, got.AdditionalImage1, got.AdditionalImage2))
+    End Sub
+
+    <Fact>
+    Public Sub FindFiltersAndSortsOnListedColumns()
+        Dim data = Db.Connect("Vehicles")
+        AddVehicle(data, "VIN1", "Honda", "2019")
+        AddVehicle(data, "VIN2", "Honda", "2021")
+        AddVehicle(data, "VIN3", "Ford", "2019")
+        Dim probe As New Vehicle(data) With {.Make = "Hon"}
+        Assert.Equal({"VIN2", "VIN1"}, probe.Find("Year", Vehicle.Direction.Descending).Select(Function(x) x.VIN))
+        Assert.Equal({"VIN1", "VIN3"}, New Vehicle(data) With {.Year = "2019"}.Find("vin").Select(Function(x) x.VIN))
+        Assert.Single(New Vehicle(data).Find("Make", Vehicle.Direction.Ascending, False, 1))
+        Assert.Throws(Of ArgumentException)(Function() probe.Find("TitleImageS1"))
+        Assert.Throws(Of ArgumentException)(Function() probe.Find("Make DESC"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteUndeleteAndPermanentDelete()
+        Dim data = Db.Connect("Vehicles")
+        Dim v = AddVehicle(data, "VIN1", "Honda", "2019")
+        v.Delete()
+        Assert.Empty(New Vehicle(data).Find())
+        Assert.Single(New Vehicle(data).Find("", Vehicle.Direction.Ascending, True))
+        v.UnDelete()
+        Assert.True(v.GetVehicle(v.UID).Active)
+        v.Delete(True)
+        Assert.Null(v.GetVehicle(v.UID))
+    End Sub
+End Class
