@@ -523,7 +523,7 @@ Imports PeldaLin
             fees = New Fee() {}
 
             strSQL = ""
-            If dblEndAmount <> 0 Then strSQL = "StartAmount >= " & dblStartAmount & " AND EndAmount <= " & dblEndAmount
+            If dblEndAmount <> 0 Then strSQL = "StartAmount >= " & dblStartAmount & " AND EndAmount <= " & dblEndAmount & " AND "
             strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "FeeTableUID", GetFeeTableID(strFeeTable), DataType.oString)
             If strSQL.IndexOf("AND") <> -1 Then strSQL = strSQL.Substring(0, strSQL.LastIndexOf("AND") - 1)
 
