@@ -155,6 +155,7 @@ Module Main
             '=====================
             Select Case DataType
                 Case DataType.oDateTime
+                    oProperty = oProperty.Replace(ChrW(&H202F), " ") ' ICU's en-US puts a narrow no-break space before AM/PM
                     Select Case DatabaseVersion
                         Case eDataBaseType.MYSQL
                             If oProperty <> "" And oProperty <> "12:00:00 AM" And oProperty <> "00:00:00 AM" Then
