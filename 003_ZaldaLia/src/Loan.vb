@@ -390,8 +390,8 @@ Public Class Loan
             strSQL += ",'" & rq(BankAccountNo) & "'"
             strSQL += ",'" & rq(BankCheckNo) & "'"
             strSQL += ",'" & rq(LoanNumber) & "'"
-            strSQL += ",'" & rq(LoanDate) & "'"
-            strSQL += ",'" & rq(EndDate) & "'"
+            strSQL += ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, LoanDate) & "'"
+            strSQL += ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, EndDate) & "'"
             strSQL += "," & LoanAmount & ""
             strSQL += "," & LoanType & ""
             strSQL += ",'" & rq(LoanFee) & "'"
@@ -444,8 +444,8 @@ Public Class Loan
             strSQL += ",UserName = '" & rq(UserName) & "'"
             strSQL += ",BankAccountNo = '" & rq(BankAccountNo) & "'"
             strSQL += ",LoanNumber = '" & rq(LoanNumber) & "'"
-            strSQL += ",LoanDate = '" & rq(LoanDate) & "'"
-            strSQL += ",EndDate = '" & rq(EndDate) & "'"
+            strSQL += ",LoanDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, LoanDate) & "'"
+            strSQL += ",EndDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, EndDate) & "'"
             strSQL += ",LoanAmount = " & LoanAmount & ""
             strSQL += ",LoanType = " & LoanType & ""
             strSQL += ",LoanFee = '" & rq(LoanFee) & "'"
@@ -605,6 +605,7 @@ Public Class Loan
                 lm.DPR = ds.Tables(0).Rows(0)("DPR").ToString()
                 lm.RateTable = ds.Tables(0).Rows(0)("RateTable").ToString()
                 lm.Status = ds.Tables(0).Rows(0)("Status").ToString()
+                lm.Notes = ds.Tables(0).Rows(0)("Notes").ToString()
 
                 lm.binPicArray = DirectCast(ds.Tables(0).Rows(0)("CheckImageS1"), Byte())
                 lm.binPicArray2 = DirectCast(ds.Tables(0).Rows(0)("CheckImageS2"), Byte())
@@ -636,7 +637,7 @@ Public Class Loan
                 Vehicle = New Vehicle(Me.data)
                 lm.Vehicle = Me.Vehicle.GetVehicle(ds.Tables(0).Rows(0)("VehicleUID").ToString())
                 Dim olr As New LoanReference(Me.data)
-                olr.ReferenceUID = Me.Customer.UID
+                olr.ReferenceUID = lm.CustomerUID
                 lm.References = olr.Find()
                 Return lm
             End If
