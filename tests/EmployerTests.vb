@@ -37,17 +37,24 @@ Public Class EmployerTests
         Assert.Throws(Of ArgumentException)(Function() probe.Find("City,"))
     End Sub
 
+    ' Soft delete (then whileDeleted checks), undelete, then permanent delete, for any of the loan classes.
+    Friend Shared Sub DeleteCycle(ByVal item As Object, ByVal reload As Func(Of Object), ByVal whileDeleted As Action)
+        item.Delete()
+        Assert.False(CBool(reload().Active))
+        whileDeleted()
+        item.UnDelete()
+        Assert.True(CBool(reload().Active))
+        item.Delete(True)
+        Assert.Null(reload())
+    End Sub
+
     <Fact>
     Public Sub SoftDeleteUndeleteAndHardDelete()
         Dim data = Db.Connect("Employers")
         Dim e = AddEmployer(data, "Acme", "Austin")
-        e.Delete()
-        Assert.Empty(New Employer(data).Find())
-        Assert.Single(New Employer(data).Find("", Employer.Direction.Ascending, True))
-        Assert.False(e.GetEmployer(e.UID).Active)
-        e.UnDelete()
-        Assert.True(e.GetEmployer(e.UID).Active)
-        e.Delete(True)
-        Assert.Null(e.GetEmployer(e.UID))
+        DeleteCycle(e, Function() e.GetEmployer(e.UID), Sub()
+                                                            Assert.Empty(New Employer(data).Find())
+                                                            Assert.Single(New Employer(data).Find("", Employer.Direction.Ascending, True))
+                                                        End Sub)
     End Sub
 End Class

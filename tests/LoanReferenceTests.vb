@@ -41,11 +41,6 @@ Public Class LoanReferenceTests
     Public Sub DeleteUndeleteAndPermanentDelete()
         Dim data = Db.Connect("LoanReferences")
         Dim r = AddReference(data, "C1", "Ann", "Lee")
-        r.Delete()
-        Assert.False(r.GetLoanReference(r.UID).Active)
-        r.UnDelete()
-        Assert.True(r.GetLoanReference(r.UID).Active)
-        r.Delete(True)
-        Assert.Null(r.GetLoanReference(r.UID))
+        EmployerTests.DeleteCycle(r, Function() r.GetLoanReference(r.UID), Sub() Assert.Empty(New LoanReference(data).Find()))
     End Sub
 End Class

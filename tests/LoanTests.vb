@@ -92,13 +92,7 @@ Public Class LoanTests
     Public Sub SoftDeleteUndeleteAndHardDelete()
         Dim data = Db.Connect("Loans")
         Dim l = NewLoan(data, "L1", "C1", 100)
-        l.Delete()
-        Assert.False(l.GetLoan(l.UID).Active)
-        Assert.Single(New Loan(data).Find())
-        l.UnDelete()
-        Assert.True(l.GetLoan(l.UID).Active)
-        l.Delete(True)
-        Assert.Null(l.GetLoan(l.UID))
+        EmployerTests.DeleteCycle(l, Function() l.GetLoan(l.UID), Sub() Assert.Single(New Loan(data).Find()))
         Assert.Empty(New Loan(data).Find())
     End Sub
 End Class

@@ -66,12 +66,9 @@ Public Class VehicleTests
     Public Sub DeleteUndeleteAndPermanentDelete()
         Dim data = Db.Connect("Vehicles")
         Dim v = AddVehicle(data, "VIN1", "Honda", "2019")
-        v.Delete()
-        Assert.Empty(New Vehicle(data).Find())
-        Assert.Single(New Vehicle(data).Find("", Vehicle.Direction.Ascending, True))
-        v.UnDelete()
-        Assert.True(v.GetVehicle(v.UID).Active)
-        v.Delete(True)
-        Assert.Null(v.GetVehicle(v.UID))
+        EmployerTests.DeleteCycle(v, Function() v.GetVehicle(v.UID), Sub()
+                                                                     Assert.Empty(New Vehicle(data).Find())
+                                                                     Assert.Single(New Vehicle(data).Find("", Vehicle.Direction.Ascending, True))
+                                                                 End Sub)
     End Sub
 End Class
