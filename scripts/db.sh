@@ -29,7 +29,8 @@ fi
 if ! mariadb-admin --no-defaults --socket="$sock" -uroot ping >/dev/null 2>&1; then
     setsid mariadbd --no-defaults --datadir="$dir/data" --socket="$sock" --port="$port" \
         --bind-address=127.0.0.1 --pid-file="$dir/mysqld.pid" --log-error="$dir/error.log" \
-        --user="$(id -un)" --sql-mode='MSSQL,NO_BACKSLASH_ESCAPES' </dev/null >/dev/null 2>&1 &
+        --user="$(id -un)" --sql-mode='MSSQL,NO_BACKSLASH_ESCAPES' \
+        --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci </dev/null >/dev/null 2>&1 &
     for _ in $(seq 60); do
         mariadb-admin --no-defaults --socket="$sock" -uroot ping >/dev/null 2>&1 && break
         sleep 0.5

@@ -29,7 +29,7 @@ Public Class SystemOptionsTests
             ElseIf TypeOf v Is SystemOptions.SuperimposeSides Then
                 p.SetValue(options, SystemOptions.SuperimposeSides.Front)
             ElseIf TypeOf v Is String Then
-                p.SetValue(options, "x'y")
+                p.SetValue(options, "x'y€")
             ElseIf TypeOf v Is Integer Then
                 p.SetValue(options, CInt(v) + 3)
             Else
