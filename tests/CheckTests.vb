@@ -27,8 +27,8 @@ Public Class CheckTests
         Dim c As New Check(data) With {.CheckNo = "1001", .TransAmount = "150.25", .TransFee = "5", .TotalAmount = "145.25", .TransDate = "12/1/2026 10:30:00 AM", .CheckDate = #11/28/2026#,
             .Memo = "rent", .RawMICR = "T021000021T 123456789U 1001", .FeeCharged = "5", .FeeExpected = "4", .CheckType = "Payroll", .LocationID = "L1", .TransID = "T1",
             .CheckImageS1Path = "s1", .CheckImageS2Path = "s2", .BadCheckImageS1Path = "b1", .BadCheckImageS2Path = "b2", .AdditionalImage1Path = "a1", .AdditionalImage2Path = "a2",
-            .CheckImageS1 = TransactionTests.Img(Color.Red), .CheckImageS2 = TransactionTests.Img(Color.Green), .BadCheckImageS1 = TransactionTests.Img(Color.Blue),
-            .BadCheckImageS2 = TransactionTests.Img(Color.Black), .AdditionalImage1 = TransactionTests.Img(Color.White), .AdditionalImage2 = TransactionTests.Img(Color.Gray)}
+            .CheckImageS1 = Db.Picture(Color.Red), .CheckImageS2 = Db.Picture(Color.Green), .BadCheckImageS1 = Db.Picture(Color.Blue),
+            .BadCheckImageS2 = Db.Picture(Color.Black), .AdditionalImage1 = Db.Picture(Color.White), .AdditionalImage2 = Db.Picture(Color.Gray)}
         c.AddNew()
         Dim expected() As String = {"1001", "150.25", "5.0000", "145.25", CStr(#12/1/2026 10:30:00 AM#), "11/28/2026", "rent", "T021000021T 123456789U 1001", "5", "4", "Payroll", "L1", "T1", "0"}
         Dim back As Check = c.GetCheck(c.UID)
@@ -52,7 +52,7 @@ Public Class CheckTests
         c.CheckDate = #11/2/2026#
         c.AdditionalImage1Path = "a1"
         c.CheckImageS1 = Nothing
-        c.AdditionalImage2 = TransactionTests.Img(Color.Blue)
+        c.AdditionalImage2 = Db.Picture(Color.Blue)
         c.Update()
         Dim back As Check = c.GetCheck(c.UID)
         Assert.Equal({"changed", "90.5", "11/2/2026", "a1"}, {back.Memo, back.TransAmount, CStr(back.CheckDate), back.AdditionalImage1Path})

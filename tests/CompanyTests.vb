@@ -2,14 +2,6 @@ Imports PeldaLin
 Imports ZaldaLia
 
 Public Class CompanyTests
-    Private Shared Function Img(ByVal c As Color) As Bitmap
-        Dim b As New Bitmap(8, 8)
-        Using g As Graphics = Graphics.FromImage(b)
-            g.Clear(c)
-        End Using
-        Return b
-    End Function
-
     Private Shared Function AddCompany(ByVal data As PeldaLinHelper, ByVal name As String, ByVal type As Company.CompanyTypes, Optional ByVal active As Boolean = True) As Company
         Dim c As New Company(data) With {.CompanyName = name, .CompanyType = type, .Active = active}
         c.AddNew()
@@ -28,7 +20,7 @@ Public Class CompanyTests
             .IDType = "DL", .IssuedBy = "TX", .DLExpireDate = "12/31/2030", .DOB = "1/2/1970", .Sex = Company.Sexes.Female,
             .FeeTable = "Standard", .CompanyType = Company.CompanyTypes.Officer, .DefaultConductor = "Ann", .PicturePath = "p.jpg",
             .AdditionalImage1Path = "a1.jpg", .AdditionalImage2Path = "a2.jpg",
-            .Picture = Img(Color.Red), .AdditionalImage1 = Img(Color.Green), .AdditionalImage2 = Img(Color.Blue)}
+            .Picture = Db.Picture(Color.Red), .AdditionalImage1 = Db.Picture(Color.Green), .AdditionalImage2 = Db.Picture(Color.Blue)}
         c.AddNew()
         Assert.Equal(36, c.UID.Length)
         Dim got As Company = c.GetCompany(c.UID)
@@ -55,14 +47,14 @@ Public Class CompanyTests
     <Fact>
     Public Sub UpdateRewritesFieldsClearsDateOfBirthAndImages()
         Dim data As PeldaLinHelper = Db.Connect("Company")
-        Dim c As New Company(data) With {.CompanyName = "Acme", .DOB = "3/4/1980", .CompanyType = Company.CompanyTypes.Officer, .Picture = Img(Color.Red)}
+        Dim c As New Company(data) With {.CompanyName = "Acme", .DOB = "3/4/1980", .CompanyType = Company.CompanyTypes.Officer, .Picture = Db.Picture(Color.Red)}
         c.AddNew()
         Dim g As Company = c.GetCompany(c.UID)
         g.CompanyName = "Acme West"
         g.City = "Dallas"
         g.DOB = ""
         g.Picture = Nothing
-        g.AdditionalImage1 = Img(Color.Green)
+        g.AdditionalImage1 = Db.Picture(Color.Green)
         g.Update()
         g = c.GetCompany(c.UID)
         Assert.Equal("Acme West|Dallas|", String.Join("|", g.CompanyName, g.City, g.DOB))

@@ -2,7 +2,7 @@ Imports ZaldaLia
 
 Public Class CustomerDocumentsTests
     Private Shared Function AddDocument(ByVal data As PeldaLin.PeldaLinHelper, ByVal customerUID As String, ByVal name As String, ByVal added As Date) As CustomerDocuments
-        Dim doc As New CustomerDocuments(data) With {.CustomerUID = customerUID, .DocumentName = name, .DateAdded = added, .Image = CustomerTests.Pic(Color.Gray, 12)}
+        Dim doc As New CustomerDocuments(data) With {.CustomerUID = customerUID, .DocumentName = name, .DateAdded = added, .Image = Db.Picture(Color.Gray, 12)}
         doc.AddNew()
         Return doc
     End Function
@@ -15,7 +15,7 @@ Public Class CustomerDocumentsTests
     Public Sub AddNewWithImageThenGet()
         Dim data = Db.Connect("CustomerDocuments")
         Dim doc As New CustomerDocuments(data) With {.CustomerUID = "c1", .DateAdded = #12/15/2024 6:29:52 PM#, .DocumentName = "Lease 'A'",
-            .DocumentDescription = "signed", .DocumentType = "Lease", .DocumentExtension = ".jpg", .ImagePath = "C:\docs\lease.jpg", .Image = CustomerTests.Pic(Color.Gray, 12)}
+            .DocumentDescription = "signed", .DocumentType = "Lease", .DocumentExtension = ".jpg", .ImagePath = "C:\docs\lease.jpg", .Image = Db.Picture(Color.Gray, 12)}
         doc.AddNew()
         Dim got = doc.GetDocument(doc.UID)
         Assert.Equal(doc.UID, got.UID)
@@ -33,7 +33,7 @@ Public Class CustomerDocumentsTests
         Dim got = doc.GetDocument(doc.UID)
         got.DocumentName = "new"
         got.DateAdded = #3/4/2021 5:06:07 PM#
-        got.Image = CustomerTests.Pic(Color.Red, 20)
+        got.Image = Db.Picture(Color.Red, 20)
         got.Update()
         got = doc.GetDocument(doc.UID)
         Assert.Equal("new", got.DocumentName)

@@ -2,14 +2,6 @@ Imports PeldaLin
 Imports ZaldaLia
 
 Public Class CustomerTests
-    Friend Shared Function Pic(ByVal colour As Color, Optional ByVal size As Integer = 8) As Image
-        Dim bmp As New Bitmap(size, size)
-        Using g As Graphics = Graphics.FromImage(bmp)
-            g.Clear(colour)
-        End Using
-        Return bmp
-    End Function
-
     Friend Shared Function Add(ByVal data As PeldaLinHelper, ByVal first As String, ByVal last As String, Optional ByVal ssn As String = "") As Customer
         Dim c As New Customer(data) With {.FirstName = first, .LastName = last, .SSN = ssn}
         c.AddNew()
@@ -25,7 +17,7 @@ Public Class CustomerTests
         Dim data = Db.Connect("Customers", "CustomerNotes")
         Dim c As New Customer(data) With {.FirstName = "Ann", .LastName = "O'Neil", .DOB = "3/4/1980", .DLExpireDate = "12/31/2030",
             .Sex = Customer.Sexes.Female, .HomeOwnership = Customer.HomeOwnerships.Rent, .MaxDailyLimit = 250.5, .OFACVerified = True,
-            .Picture = Pic(Color.Red, 10), .AdditionalImage1 = Pic(Color.Green, 12), .AdditionalImage2 = Pic(Color.Blue, 14)}
+            .Picture = Db.Picture(Color.Red, 10), .AdditionalImage1 = Db.Picture(Color.Green, 12), .AdditionalImage2 = Db.Picture(Color.Blue, 14)}
         c.AddNew()
         Dim got = c.GetCustomer(c.UID)
         Assert.Equal("O'Neil", got.LastName)
@@ -43,14 +35,14 @@ Public Class CustomerTests
     <Fact>
     Public Sub UpdateKeepsStoredImagesWhenLoadedWithoutImages()
         Dim data = Db.Connect("Customers", "CustomerNotes")
-        Dim c As New Customer(data) With {.FirstName = "Ann", .LastName = "Lee", .DOB = "3/4/1980", .Picture = Pic(Color.Red)}
+        Dim c As New Customer(data) With {.FirstName = "Ann", .LastName = "Lee", .DOB = "3/4/1980", .Picture = Db.Picture(Color.Red)}
         c.AddNew()
         Dim got = c.GetCustomerNoImages(c.UID)
         Assert.Null(got.Picture)
         got.LastName = "Lee-Smith"
         got.DOB = ""
         got.City = "Austin"
-        got.AdditionalImage1 = Pic(Color.Green, 9)
+        got.AdditionalImage1 = Db.Picture(Color.Green, 9)
         got.Update()
         got = c.GetCustomer(c.UID)
         Assert.Equal("Lee-Smith", got.LastName)
@@ -101,7 +93,7 @@ Public Class CustomerTests
     Public Sub FindAndFindWithPagingWithoutImages()
         Dim data = Db.Connect("Customers", "CustomerNotes")
         For Each name In {"Eve", "Bob", "Dan", "Ann", "Cal"}
-            Dim c As New Customer(data) With {.FirstName = name, .LastName = "Lee", .Picture = Pic(Color.Red)}
+            Dim c As New Customer(data) With {.FirstName = name, .LastName = "Lee", .Picture = Db.Picture(Color.Red)}
             c.AddNew()
             If name = "Eve" Then c.Delete(c)
         Next
@@ -158,7 +150,7 @@ Public Class CustomerTests
         Assert.False(c.HasBadChecks)
         Assert.True(other.HasBadChecks)
         Assert.False(c.HasDocuments)
-        Dim doc As New CustomerDocuments(data) With {.CustomerUID = c.UID, .DocumentName = "lease", .Image = Pic(Color.Gray)}
+        Dim doc As New CustomerDocuments(data) With {.CustomerUID = c.UID, .DocumentName = "lease", .Image = Db.Picture(Color.Gray)}
         doc.AddNew()
         Assert.True(c.HasDocuments)
         Assert.False(other.HasDocuments)
@@ -167,7 +159,7 @@ Public Class CustomerTests
     <Fact>
     Public Sub ClearsPictureIdAndFingerprintImages()
         Dim data = Db.Connect("Customers", "CustomerNotes")
-        Dim c As New Customer(data) With {.FirstName = "Ann", .Picture = Pic(Color.Red), .AdditionalImage1 = Pic(Color.Green), .AdditionalImage2 = Pic(Color.Blue)}
+        Dim c As New Customer(data) With {.FirstName = "Ann", .Picture = Db.Picture(Color.Red), .AdditionalImage1 = Db.Picture(Color.Green), .AdditionalImage2 = Db.Picture(Color.Blue)}
         c.AddNew()
         c.DeleteCustomerPicture()
         Dim got = c.GetCustomer(c.UID)

@@ -38,4 +38,15 @@ Public Module Db
         Next
         Return data
     End Function
+
+    ''' <summary>
+    ''' A real image for the image properties: a square of one colour.
+    ''' </summary>
+    Public Function Picture(ByVal colour As Color, Optional ByVal size As Integer = 8) As Bitmap
+        Dim b As New Bitmap(size, size)
+        Using g As Graphics = Graphics.FromImage(b)
+            g.Clear(colour)
+        End Using
+        Return b
+    End Function
 End Module

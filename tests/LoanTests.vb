@@ -4,10 +4,10 @@ Public Class LoanTests
     Private Shared Function NewLoan(ByVal data As PeldaLin.PeldaLinHelper, ByVal location As String, ByVal customer As String, ByVal amount As Double) As Loan
         Dim l As New Loan(data) With {.LocationID = location, .CustomerUID = customer, .LoanAmount = amount, .LoanNumber = "LN-" & amount, .UserName = "clerk",
             .LoanDate = #3/15/2024 2:30:00 PM#, .EndDate = #3/29/2024#, .LoanFee = "15", .LoanRate = "15%", .APR = 391.07, .InterestCharge = 15, .TotalLoanRepayment = amount + 15, .Notes = "first loan"}
-        l.CheckImageS1 = VehicleTests.Picture(8, Color.Red)
-        l.CheckImageS2 = VehicleTests.Picture(9, Color.Green)
-        l.AdditionalImage1 = VehicleTests.Picture(10, Color.Blue)
-        l.AdditionalImage2 = VehicleTests.Picture(11, Color.Black)
+        l.CheckImageS1 = Db.Picture(Color.Red, 8)
+        l.CheckImageS2 = Db.Picture(Color.Green, 9)
+        l.AdditionalImage1 = Db.Picture(Color.Blue, 10)
+        l.AdditionalImage2 = Db.Picture(Color.Black, 11)
         l.AddNew()
         Return l
     End Function
@@ -39,7 +39,7 @@ Public Class LoanTests
         got.Status = Loan.StatusCodes.Poor
         got.Notes = "paid late"
         got.EndDate = #4/12/2024#
-        got.CheckImageS1 = VehicleTests.Picture(16, Color.White)
+        got.CheckImageS1 = Db.Picture(Color.White, 16)
         got.AdditionalImage2 = Nothing
         got.Update()
         got = l.GetLoan(l.UID)

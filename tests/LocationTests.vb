@@ -1,18 +1,10 @@
 Imports ZaldaLia
 
 Public Class LocationTests
-    Private Shared Function Logo(ByVal size As Integer) As Bitmap
-        Dim b As New Bitmap(size, size)
-        Using g As Graphics = Graphics.FromImage(b)
-            g.Clear(Color.Red)
-        End Using
-        Return b
-    End Function
-
     Private Shared Function AddStore(ByVal data As PeldaLin.PeldaLinHelper, ByVal name As String, ByVal corporate As Boolean) As Location
         Dim l As New Location(data) With {.CompanyName = name, .Address1 = "1 O'Hara St", .City = "Austin", .State = "TX", .ZipCode = "78701",
             .Owner1 = "Ann", .Owner2 = "Bob", .Email = "a@b.com", .ServiceURL = "http://svc", .ServiceUserName = "su", .ServicePassword = "sp",
-            .StoreNumber = "7", .IsCorporate = corporate, .CompanyLogo = Logo(8)}
+            .StoreNumber = "7", .IsCorporate = corporate, .CompanyLogo = Db.Picture(Color.Red, 8)}
         l.Phone.PhoneNumber = "555-0100"
         l.Fax.PhoneNumber = "555-0101"
         l.AddNew()

@@ -4,14 +4,6 @@ Imports ZaldaLia
 Public Class TransactionTests
     Friend Shared ReadOnly Tables() As String = {"Transactions", "TransactionNotes", "Checks", "OtherCharges", "Customers", "CustomerNotes", "Company", "CustBanks", "Banks"}
 
-    Friend Shared Function Img(ByVal colour As Color) As Image
-        Dim picture As New Bitmap(8, 8)
-        Using g As Graphics = Graphics.FromImage(picture)
-            g.Clear(colour)
-        End Using
-        Return picture
-    End Function
-
     Friend Shared Function NewCustomer(ByVal data As PeldaLinHelper, ByVal first As String) As Customer
         Dim c As New Customer(data) With {.FirstName = first, .LastName = "Doe"}
         c.AddNew()
@@ -34,7 +26,7 @@ Public Class TransactionTests
 
     Friend Shared Function NewCheck(ByVal data As PeldaLinHelper, ByVal no As Integer, ByVal amount As Double) As Check
         Dim c As New Check(data) With {.CheckNo = CStr(no), .TransAmount = CStr(amount), .TransFee = "2", .TotalAmount = CStr(amount - 2), .TransDate = CStr(Now), .Memo = "pay " & no, .LocationID = "L1"}
-        c.CheckImageS1 = Img(Color.Red)
+        c.CheckImageS1 = Db.Picture(Color.Red)
         c.AddNew()
         Return c
     End Function

@@ -1,24 +1,16 @@
 Imports ZaldaLia
 
 Public Class VehicleTests
-    Friend Shared Function Picture(ByVal size As Integer, ByVal colour As Color) As Bitmap
-        Dim b As New Bitmap(size, size)
-        Using g = Graphics.FromImage(b)
-            g.Clear(colour)
-        End Using
-        Return b
-    End Function
-
     Friend Shared Function Widths(ParamArray images() As Image) As Object()
         Return images.Select(Function(i) If(i Is Nothing, CObj(Nothing), i.Width)).ToArray()
     End Function
 
     Friend Shared Function AddVehicle(ByVal data As PeldaLin.PeldaLinHelper, ByVal vin As String, ByVal make As String, ByVal year As String) As Vehicle
         Dim v As New Vehicle(data) With {.VIN = vin, .Make = make, .Model = "Civic", .Year = year, .ExteriorColor = "Red", .Mileage = "42000", .TagNumber = "ABC123", .Notes = "clean"}
-        v.TitleImageS1 = Picture(8, Color.Red)
-        v.TitleImageS2 = Picture(9, Color.Green)
-        v.AdditionalImage1 = Picture(10, Color.Blue)
-        v.AdditionalImage2 = Picture(11, Color.Black)
+        v.TitleImageS1 = Db.Picture(Color.Red, 8)
+        v.TitleImageS2 = Db.Picture(Color.Green, 9)
+        v.AdditionalImage1 = Db.Picture(Color.Blue, 10)
+        v.AdditionalImage2 = Db.Picture(Color.Black, 11)
         v.AddNew()
         Return v
     End Function
@@ -40,7 +32,7 @@ Public Class VehicleTests
         Dim v = AddVehicle(data, "VIN1", "Honda", "2019")
         Dim got = v.GetVehicle(v.UID)
         got.Mileage = "50000"
-        got.TitleImageS1 = Picture(16, Color.White)
+        got.TitleImageS1 = Db.Picture(Color.White, 16)
         got.AdditionalImage2 = Nothing
         got.Update()
         got = v.GetVehicle(v.UID)
