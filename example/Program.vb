@@ -67,7 +67,7 @@ Module Program
 
         Dim search As New ZaldaLia.Transaction(data)
         search.LocationID = store.UID
-        search.CustomerID = customer.UID
+        search.Customer = customer
         For Each found As ZaldaLia.Transaction In search.Find()
             Console.WriteLine("Found transaction " & found.TransactionNumber & " of " & found.TransDate.ToShortDateString & ": " &
                 found.Customer.FirstName & " " & found.Customer.LastName & ", check " & found.Check.CheckNo &

@@ -176,5 +176,13 @@ Public Class TransactionTests
         Assert.Null(chk.GetCheck(chk.UID))
         Assert.Empty(charge.GetOtherCharges(t.TransactionID))
         Assert.NotNull(finder.GetTransaction(keep.TransactionID).Check)
+
+        ' A sale of other charges only has no check.
+        Dim sale As Transaction = NewTrans(data, "C", NewCustomer(data, "Bob"), Nothing, Nothing, Nothing)
+        charge.TransactionID = sale.TransactionID
+        charge.AddNew()
+        sale.Delete(finder.GetTransaction(sale.TransactionID))
+        Assert.Null(finder.GetTransaction(sale.TransactionID))
+        Assert.Empty(charge.GetOtherCharges(sale.TransactionID))
     End Sub
 End Class

@@ -857,7 +857,7 @@ Public Class Transaction
                 Throw data.LastDataError.GetException
             End If
 
-            SQL = "DELETE FROM Checks WHERE CheckID = '" & rq(Transaction.Check.UID) & "'"
+            SQL = "DELETE FROM Checks WHERE CheckID = '" & rq(Transaction.Check?.UID) & "'"
 
             bSuccessful = data.ExecuteNonQuery(data.GetConnectionString(), SQL)
 
