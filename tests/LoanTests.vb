@@ -3,7 +3,8 @@ Imports ZaldaLia
 Public Class LoanTests
     Private Shared Function NewLoan(ByVal data As PeldaLin.PeldaLinHelper, ByVal location As String, ByVal customer As String, ByVal amount As Double) As Loan
         Dim l As New Loan(data) With {.LocationID = location, .CustomerUID = customer, .LoanAmount = amount, .LoanNumber = "LN-" & amount, .UserName = "clerk",
-            .LoanDate = #3/15/2024 2:30:00 PM#, .EndDate = #3/29/2024#, .LoanFee = "15", .LoanRate = "15%", .APR = 391.07, .InterestCharge = 15, .TotalLoanRepayment = amount + 15, .Notes = "first loan"}
+            .LoanDate = #3/15/2024 2:30:00 PM#, .EndDate = #3/29/2024#, .LoanFee = "15", .LoanRate = "15%", .APR = 391.07, .InterestCharge = 15, .TotalLoanRepayment = amount + 15, .Notes = "first loan",
+            .CheckImageS1Path = "/scans/s1.tif", .CheckImageS2Path = "/scans/s2.tif", .AdditionalImage1Path = "/scans/a1.tif", .AdditionalImage2Path = "/scans/a2.tif"}
         l.CheckImageS1 = Db.Picture(Color.Red, 8)
         l.CheckImageS2 = Db.Picture(Color.Green, 9)
         l.AdditionalImage1 = Db.Picture(Color.Blue, 10)
@@ -14,6 +15,10 @@ Public Class LoanTests
 
     Private Shared Function Images(ByVal l As Loan) As Object()
         Return VehicleTests.Widths(l.CheckImageS1, l.CheckImageS2, l.AdditionalImage1, l.AdditionalImage2)
+    End Function
+
+    Private Shared Function Paths(ByVal l As Loan) As String()
+        Return {l.CheckImageS1Path, l.CheckImageS2Path, l.AdditionalImage1Path, l.AdditionalImage2Path}
     End Function
 
     <Fact>
@@ -28,6 +33,7 @@ Public Class LoanTests
         Assert.Equal(New Object() {"L1", 1001, "C1", 200.0, "LN-200", #3/15/2024 2:30:00 PM#, #3/29/2024#, "15%", 391.07, 215.0, "first loan", Loan.StatusCodes.Great, True},
                      New Object() {got.LocationID, got.TransactionNumber, got.CustomerUID, got.LoanAmount, got.LoanNumber, got.LoanDate, got.EndDate, got.LoanRate, got.APR, got.TotalLoanRepayment, got.Notes, got.Status, got.Active})
         Assert.Equal(New Object() {8, 9, 10, 11}, Images(got))
+        Assert.Equal({"/scans/s1.tif", "/scans/s2.tif", "/scans/a1.tif", "/scans/a2.tif"}, Paths(got))
         Assert.Null(first.GetLoan("no-such-uid"))
     End Sub
 
@@ -38,13 +44,16 @@ Public Class LoanTests
         Dim got = l.GetLoan(l.UID)
         got.Status = Loan.StatusCodes.Poor
         got.Notes = "paid late"
-        got.EndDate = #4/12/2024#
+        got.LoanDate = #4/12/2024#
+        got.EndDate = Nothing
+        got.AdditionalImage1Path = "/scans/a1-new.tif"
         got.CheckImageS1 = Db.Picture(Color.White, 16)
         got.AdditionalImage2 = Nothing
         got.Update()
         got = l.GetLoan(l.UID)
-        Assert.Equal(New Object() {Loan.StatusCodes.Poor, "paid late", #4/12/2024#, 1000}, New Object() {got.Status, got.Notes, got.EndDate, got.TransactionNumber})
+        Assert.Equal(New Object() {Loan.StatusCodes.Poor, "paid late", #4/12/2024#, Date.MinValue, 1000}, New Object() {got.Status, got.Notes, got.LoanDate, got.EndDate, got.TransactionNumber})
         Assert.Equal(New Object() {16, 9, 10, Nothing}, Images(got))
+        Assert.Equal({"/scans/s1.tif", "/scans/s2.tif", "/scans/a1-new.tif", "/scans/a2.tif"}, Paths(got))
     End Sub
 
     <Fact>
@@ -80,11 +89,12 @@ Public Class LoanTests
         LoanReferenceTests.AddReference(data, customer.UID, "Dee", "Ray")
         LoanReferenceTests.AddReference(data, coApplicant.UID, "Eve", "Fox")
         Dim l As New Loan(data) With {.CustomerUID = customer.UID, .CustomerEmployerUID = employer.UID, .CoApplicantUID = coApplicant.UID,
-            .CoApplicantEmployerUID = coEmployer.UID, .BankUID = "B1", .VehicleUID = car.UID, .LoanDate = #3/15/2024#, .EndDate = #3/29/2024#}
+            .CoApplicantEmployerUID = coEmployer.UID, .BankUID = "B1", .VehicleUID = car.UID, .LoanDate = #3/15/2024#}
         l.AddNew()
         Dim got = l.GetLoan(l.UID)
         Assert.Equal(New Object() {"Ann", "Acme", "Bob", "Globex", "First Bank", "VIN1"},
                      New Object() {got.Customer.FirstName, got.CustomerEmployer.CompanyName, got.CoApplicant.FirstName, got.CoApplicantEmployer.CompanyName, got.Bank.BankName, got.Vehicle.VIN})
+        Assert.Equal(New Object() {#3/15/2024#, Date.MinValue}, New Object() {got.LoanDate, got.EndDate})
         Assert.Equal({"Cid", "Dee"}, got.References.Select(Function(r) r.FirstName).OrderBy(Function(n) n))
     End Sub
 

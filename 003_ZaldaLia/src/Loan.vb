@@ -75,9 +75,6 @@ Public Class Loan
     Private binPicture, binPicture2, binAddImage, binAddImage2 As Image
 
 
-    ''' <summary>
-    ''' The path columns are loaded by GetLoan but never written by AddNew or Update.
-    ''' </summary>
     Public Property CheckImageS1Path As String
     Public Property CheckImageS2Path As String
     Public Property AdditionalImage1Path As String
@@ -374,6 +371,10 @@ Public Class Loan
             strSQL += ",APR"
             strSQL += ",DPR"
             strSQL += ",Notes"
+            strSQL += ",CheckImageS1Path"
+            strSQL += ",CheckImageS2Path"
+            strSQL += ",AddImage1Path"
+            strSQL += ",AddImage2Path"
             ' Status is not part of the insert. Only Update writes it.
             strSQL += ",TransactionNo"
             strSQL += ")"
@@ -404,6 +405,10 @@ Public Class Loan
             strSQL += "," & APR & ""
             strSQL += "," & DPR & ""
             strSQL += ",'" & rq(Notes) & "'"
+            strSQL += ",'" & rq(CheckImageS1Path) & "'"
+            strSQL += ",'" & rq(CheckImageS2Path) & "'"
+            strSQL += ",'" & rq(AdditionalImage1Path) & "'"
+            strSQL += ",'" & rq(AdditionalImage2Path) & "'"
             strSQL += "," & TransactionNumber & ""
             strSQL += ")"
             bln = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
@@ -459,6 +464,10 @@ Public Class Loan
             strSQL += ",DPR = " & DPR & ""
             strSQL += ",Status = " & Status & ""
             strSQL += ",Notes = '" & rq(Notes) & "'"
+            strSQL += ",CheckImageS1Path = '" & rq(CheckImageS1Path) & "'"
+            strSQL += ",CheckImageS2Path = '" & rq(CheckImageS2Path) & "'"
+            strSQL += ",AddImage1Path = '" & rq(AdditionalImage1Path) & "'"
+            strSQL += ",AddImage2Path = '" & rq(AdditionalImage2Path) & "'"
             strSQL += " WHERE UID = '" & UID & "'"
             bln = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
             If Not bln Then Throw (data.LastDataError.GetException)

@@ -43,7 +43,7 @@ Module Main
             Case eDataBaseType.SQL2K
                 Return CType(Convert.ToDateTime(dtDate), String)
             Case eDataBaseType.MYSQL
-                Dim dtVal As DateTime = Convert.ToDateTime(dtDate)
+                Dim dtVal As DateTime = If(dtDate Is Nothing, Nothing, DateTime.Parse(dtDate, Nothing, Globalization.DateTimeStyles.NoCurrentDateDefault))
                 Return dtVal.ToString("yyyy-MM-dd HH:mm:ss")
             Case Else
                 Return CType(Convert.ToDateTime(dtDate), String)

@@ -270,6 +270,8 @@ Public Class Vehicle
             Query &= ",Features"
             Query &= ",TagNumber"
             Query &= ",Notes"
+            Query &= ",AddImage1Path"
+            Query &= ",AddImage2Path"
             Query &= ")"
             Query &= " VALUES('" & vUID & "'"
             Query &= ",'" & rq(VIN) & "'"
@@ -283,6 +285,8 @@ Public Class Vehicle
             Query &= ",'" & rq(Features) & "'"
             Query &= ",'" & rq(TagNumber) & "'"
             Query &= ",'" & rq(Notes) & "'"
+            Query &= ",'" & rq(AdditionalImage1Path) & "'"
+            Query &= ",'" & rq(AdditionalImage2Path) & "'"
             Query &= ")"
             tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
             If Not tmp Then Throw data.LastDataError.GetException
@@ -311,6 +315,8 @@ Public Class Vehicle
             Query &= ",Features = '" & rq(Features) & "'"
             Query &= ",TagNumber = '" & rq(TagNumber) & "'"
             Query &= ",Notes = '" & rq(Notes) & "'"
+            Query &= ",AddImage1Path = '" & rq(AdditionalImage1Path) & "'"
+            Query &= ",AddImage2Path = '" & rq(AdditionalImage2Path) & "'"
             Query &= " WHERE UID = '" & UID & "'"
             tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
             If Not tmp Then Throw data.LastDataError.GetException
