@@ -11,5 +11,9 @@ Public Class DataSetHelperTests
         Assert.Null(dsh(7))
         ' A name that isn't there gives an empty field, not an error.
         Assert.Equal("", dsh("Missing").Value)
+        dsh = New DataSetHelper().Create("First=>Jo,Last=>Smith", ",", "=>")
+        Assert.Equal({"Jo", "Smith"}, {dsh("First").Value, dsh(1).Value})
+        Assert.Equal(0, New DataSetHelper().Create("JustText", "|", "=").FieldCount)
+        Assert.Equal(0, New DataSetHelper().FieldCount)
     End Sub
 End Class

@@ -581,7 +581,7 @@ Public Class DataSetHelper
 
     Public ReadOnly Property FieldCount() As Integer
         Get
-            Return fld.Length
+            Return GetUpperBound(fld) + 1
         End Get
     End Property
 
@@ -623,7 +623,7 @@ Public Class DataSetHelper
 
                 If strFields(i) <> "" And strFields(i).Contains(valueDelimeter) Then
                     Dim name As String = strFields(i).Substring(0, strFields(i).IndexOf(valueDelimeter))
-                    Dim value As String = strFields(i).Substring(strFields(i).IndexOf(valueDelimeter) + 1)
+                    Dim value As String = strFields(i).Substring(strFields(i).IndexOf(valueDelimeter) + valueDelimeter.Length)
 
                     ReDim Preserve fld(GetUpperBound(fld) + 1)
 
