@@ -81,6 +81,25 @@ Public Class PeldaLinTests
         Assert.Contains("nowhere", data.LastDataError.GetException.Message)
         Assert.False(data.ExecuteNonQuery(cs, "UPDATE NoSuchTable SET x = 1"))
         Assert.Equal("UPDATE NoSuchTable SET x = 1", data.LastDataError.GetException.HelpLink)
+        Using reader As IDataReader = data.ExecuteReader(cs, "SELECT BankName FROM Banks WHERE BankID = 'B1'")
+            Assert.True(reader.Read())
+            Assert.Equal("Renamed", reader.GetString(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailuresAfterOpenGiveTheConnectionBack()
+        Dim data As PeldaLinHelper = Db.Connect()
+        ' A pool of one: a failed call that kept its connection leaves none for the next call.
+        Dim cs As String = data.GetConnectionString & "Max Pool Size=1;Connection Timeout=3;"
+        Dim failures() As Func(Of Boolean) = {
+            Function() data.ExecuteScalar(cs, "SELECT nothing FROM nowhere") Is Nothing,
+            Function() data.ExecuteCommand(cs, "NoSuchRoutine") Is Nothing,
+            Function() Not data.ExecuteBinaryInsert(cs, "INSERT INTO nowhere (x) VALUES (@x)", "@x", New Byte() {1})}
+        For Each fails In failures
+            Assert.True(fails())
+            Assert.Equal("1", data.ExecuteScalar(cs, "SELECT 1")?.ToString)
+        Next
     End Sub
 
     <Fact>

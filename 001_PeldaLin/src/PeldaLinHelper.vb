@@ -240,7 +240,7 @@ Public Class PeldaLinHelper
         End Try
     End Function
 
-    Public Function ExecuteReader(ByVal connstr As String, ByVal sql As String) As SqlDataReader
+    Public Function ExecuteReader(ByVal connstr As String, ByVal sql As String) As IDataReader
         sql = Me.ConvertSQLSyntax(sql)
         Dim objCmd
         Dim objConn As Object
@@ -264,7 +264,7 @@ Public Class PeldaLinHelper
             objConn.Open()
             objCmd.CommandTimeout = intCommandTimeOut
             ' The connection is closed when the caller closes the reader
-            Dim myReader As SqlDataReader = objCmd.ExecuteReader(CommandBehavior.CloseConnection)
+            Dim myReader As IDataReader = objCmd.ExecuteReader(CommandBehavior.CloseConnection)
             objCmd.Dispose()
             Return myReader
         Catch ex As Exception
@@ -353,10 +353,10 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteScalar(ByVal connstr As String, ByVal sql As String) As Object
+        Dim objCmd
+        Dim objConn As Object
         Try
             sql = Me.ConvertSQLSyntax(sql)
-            Dim objCmd
-            Dim objConn As Object
 
             Select Case enumLoginInfo.DatabaseType
                 Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
@@ -389,6 +389,8 @@ Public Class PeldaLinHelper
             ' gives Nothing plus LastDataError.
             ex.HelpLink = sql
             oLastDataError = New DataError(ex)
+            If Not IsNothing(objCmd) Then objCmd.Dispose()
+            If Not IsNothing(objConn) Then objConn.Dispose()
             Return Nothing
         End Try
     End Function
@@ -405,10 +407,10 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteCommand(ByVal connstr As String, ByVal sql As String) As Object
+        Dim objCmd
+        Dim objConn As Object
         Try
             sql = Me.ConvertSQLSyntax(sql)
-            Dim objCmd
-            Dim objConn As Object
             Dim objPr
 
             Select Case enumLoginInfo.DatabaseType
@@ -448,12 +450,16 @@ Public Class PeldaLinHelper
             ' The return value is only filled in after ExecuteNonQuery has completed, so read
             ' it after execution.
             Dim returnObj As Object = objCmd.Parameters.Item("@Return").Value
+            objCmd.Dispose()
             objConn.close()
+            objConn.Dispose()
 
             Return returnObj
         Catch ex As Exception
             ex.HelpLink = sql
             oLastDataError = New DataError(ex)
+            If Not IsNothing(objCmd) Then objCmd.Dispose()
+            If Not IsNothing(objConn) Then objConn.Dispose()
             Return Nothing
         End Try
     End Function
@@ -470,10 +476,10 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteBinaryInsert(ByVal connstr As String, ByVal sql As String, ByVal variable As String, ByVal data() As Byte) As Object
+        Dim objCmd
+        Dim objConn As Object
         Try
             sql = Me.ConvertSQLSyntax(sql)
-            Dim objCmd
-            Dim objConn As Object
             Dim objPr
 
             Select Case enumLoginInfo.DatabaseType
@@ -512,6 +518,8 @@ Public Class PeldaLinHelper
         Catch ex As Exception
             ex.HelpLink = sql
             oLastDataError = New DataError(ex)
+            If Not IsNothing(objCmd) Then objCmd.Dispose()
+            If Not IsNothing(objConn) Then objConn.Dispose()
             Return False
         End Try
     End Function
