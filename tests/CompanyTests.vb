@@ -40,6 +40,14 @@ Public Class CompanyTests
             Assert.Equal(New Size(8, 8), image.Size)
         Next
         Assert.True(bare.Picture Is Nothing AndAlso bare.AdditionalImage1 Is Nothing AndAlso bare.AdditionalImage2 Is Nothing)
+        ' Saved from a read without images, the record keeps its images and their paths.
+        bare.City = "Dallas"
+        bare.Update()
+        Dim found As Company = New Company(data) With {.CompanyType = Company.CompanyTypes.Officer}.FindNoImages()(0)
+        found.Update()
+        got = c.GetCompany(c.UID)
+        Assert.Equal("Dallas|p.jpg|a1.jpg|a2.jpg", String.Join("|", got.City, got.PicturePath, got.AdditionalImage1Path, got.AdditionalImage2Path))
+        Assert.Equal(New Object() {8, 8, 8}, VehicleTests.Widths(got.Picture, got.AdditionalImage1, got.AdditionalImage2))
         Assert.Null(c.GetCompany("no-such-id"))
         Assert.Null(c.GetCompanyNoImages(""))
     End Sub

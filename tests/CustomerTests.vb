@@ -35,18 +35,19 @@ Public Class CustomerTests
     <Fact>
     Public Sub UpdateKeepsStoredImagesWhenLoadedWithoutImages()
         Dim data = Db.Connect("Customers", "CustomerNotes")
-        Dim c As New Customer(data) With {.FirstName = "Ann", .LastName = "Lee", .DOB = "3/4/1980", .Picture = Db.Picture(Color.Red)}
+        Dim c As New Customer(data) With {.FirstName = "Ann", .LastName = "Lee", .DOB = "3/4/1980", .Picture = Db.Picture(Color.Red), .PicturePath = "ann.jpg", .AdditionalImage2Path = "lease.tif"}
         c.AddNew()
         Dim got = c.GetCustomerNoImages(c.UID)
         Assert.Null(got.Picture)
         got.LastName = "Lee-Smith"
         got.DOB = ""
         got.City = "Austin"
+        got.MaxDailyLimit = 99.75
         got.AdditionalImage1 = Db.Picture(Color.Green, 9)
-        got.Update()
+        Db.UnderCommaCulture(Sub() got.Update())
         got = c.GetCustomer(c.UID)
         Assert.Equal("Lee-Smith", got.LastName)
-        Assert.Equal("Austin", got.City)
+        Assert.Equal("Austin|ann.jpg|lease.tif|99.75", String.Join("|", got.City, got.PicturePath, got.AdditionalImage2Path, got.MaxDailyLimit))
         Assert.Null(got.DOB)
         Assert.Equal(New Size(8, 8), got.Picture.Size)
         Assert.Equal(New Size(9, 9), got.AdditionalImage1.Size)

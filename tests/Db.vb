@@ -40,6 +40,18 @@ Public Module Db
     End Function
 
     ''' <summary>
+    ''' Runs a step under a culture that writes decimals with a comma (de-DE), then goes back to en-US.
+    ''' </summary>
+    Public Sub UnderCommaCulture(ByVal action As Action)
+        CultureInfo.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            action()
+        Finally
+            CultureInfo.CurrentCulture = New CultureInfo("en-US")
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A real image for the image properties: a square of one colour.
     ''' </summary>
     Public Function Picture(ByVal colour As Color, Optional ByVal size As Integer = 8) As Bitmap

@@ -13,7 +13,7 @@ Public Class DrawerEntriesTests
         Dim data = Db.Connect("DrawerEntries")
         Dim stamp As New Date(2026, 3, 4, 15, 30, 0)
         Dim first As New DrawerEntries(data) With {.DrawerID = "D1", .EntryDate = stamp, .EntryAmount = 25.5, .EntryType = DrawerEntries.eEntryType.OpeningBalance, .TransactionID = "T0", .Memo = "it's open"}
-        first.AddNew()
+        Db.UnderCommaCulture(Sub() first.AddNew())
         Dim second = Add(data, "D1", -10, "out")
         Add(data, "D2", 5, "other")
         Dim entries = New DrawerEntries(data).GetDrawerEntries("D1")

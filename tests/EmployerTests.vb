@@ -16,9 +16,10 @@ Public Class EmployerTests
                      New Object() {got.CompanyName, got.City, got.OfficePhone, got.Website, got.StartDate, got.Income, got.Notes, got.Active})
         got.City = "Dallas"
         got.StartDate = New Date(2021, 7, 1)
-        got.Update()
+        got.Income = 2000.75
+        Db.UnderCommaCulture(Sub() got.Update())
         got = e.GetEmployer(e.UID)
-        Assert.Equal(New Object() {"Dallas", #7/1/2021#}, New Object() {got.City, got.StartDate})
+        Assert.Equal(New Object() {"Dallas", #7/1/2021#, 2000.75}, New Object() {got.City, got.StartDate, got.Income})
         Assert.Null(e.GetEmployer("no-such-uid"))
     End Sub
 

@@ -15,7 +15,9 @@ Public Class FeeTests
     Public Sub AddCreatesTableOnceAndGetReadsItBack()
         Dim data = Db.Connect("Fees", "FeeTable")
         Dim f = AddFee(data, "Standard", 0, 100, "2.5%", True)
-        AddFee(data, "Standard", 100.01, 500, "5")
+        Dim second As Fee = Nothing
+        Db.UnderCommaCulture(Sub() second = AddFee(data, "Standard", 100.01, 500, "5"))
+        Assert.Equal(New Object() {100.01, 500.0, 0.5}, New Object() {f.GetFee(second.UID).StartAmount, f.GetFee(second.UID).EndAmount, f.GetFee(second.UID).AdditionalCharge})
         Dim tables = New Fee(data).EnumerateFeeTables()
         Assert.Single(tables)
         Assert.Equal(New Object() {"Standard", True, True, False}, New Object() {tables(0).Name, tables(0).Restricted, tables(0).IsDefault, tables(0).IsDeleted})
@@ -37,7 +39,7 @@ Public Class FeeTests
         f.AdditionalCharge = 1.25
         f.Restricted = False
         f.IsDefault = True
-        f.Update(f)
+        Db.UnderCommaCulture(Sub() f.Update(f))
         Dim got = f.GetFee(f.UID)
         Assert.Equal(New Object() {10.0, "3", 1.25, False, True}, New Object() {got.StartAmount, got.FeeAmount, got.AdditionalCharge, got.Restricted, got.IsDefault})
         Assert.Equal("New", f.GetDefaultFeeTableName())
@@ -72,6 +74,8 @@ Public Class FeeTests
         AddFee(data, "Other", 0, 1000, "9")
         Dim probe As New Fee(data) With {.TableName = "Standard", .Amount = 250.75}
         Assert.Equal("5", probe.GetFeeAmount().FeeAmount)
+        probe.Amount = 100.005
+        Db.UnderCommaCulture(Sub() Assert.Null(probe.GetFeeAmount()))
         probe.Amount = 100
         Assert.Equal("2", probe.GetFeeAmount().FeeAmount)
         probe.Amount = 900
@@ -87,9 +91,9 @@ Public Class FeeTests
         AddFee(data, "Other", 0, 100, "1")
         Dim probe As New Fee(data) With {.TableName = "Standard"}
         Assert.Equal({"9", "5", "2"}, probe.Find("startamount", Fee.Direction.Descending).Select(Function(x) x.FeeAmount))
-        probe.StartAmount = 100
+        probe.StartAmount = 100.005
         probe.EndAmount = 1000
-        Assert.Equal({"5", "9"}, probe.Find("StartAmount", Fee.Direction.Ascending).Select(Function(x) x.FeeAmount))
+        Db.UnderCommaCulture(Sub() Assert.Equal({"5", "9"}, probe.Find("StartAmount", Fee.Direction.Ascending).Select(Function(x) x.FeeAmount)))
         Assert.Throws(Of ArgumentException)(Function() probe.Find("FeeAmount; DROP TABLE Fees", Fee.Direction.Ascending))
     End Sub
 End Class

@@ -49,9 +49,11 @@ Public Class LoanTests
         got.AdditionalImage1Path = "/scans/a1-new.tif"
         got.CheckImageS1 = Db.Picture(Color.White, 16)
         got.AdditionalImage2 = Nothing
-        got.Update()
+        got.BankCheckNo = "2044"
+        got.LoanAmount = 150.25
+        Db.UnderCommaCulture(Sub() got.Update())
         got = l.GetLoan(l.UID)
-        Assert.Equal(New Object() {Loan.StatusCodes.Poor, "paid late", #4/12/2024#, Date.MinValue, 1000}, New Object() {got.Status, got.Notes, got.LoanDate, got.EndDate, got.TransactionNumber})
+        Assert.Equal(New Object() {Loan.StatusCodes.Poor, "paid late", #4/12/2024#, Date.MinValue, 1000, "2044", 150.25}, New Object() {got.Status, got.Notes, got.LoanDate, got.EndDate, got.TransactionNumber, got.BankCheckNo, got.LoanAmount})
         Assert.Equal(New Object() {16, 9, 10, Nothing}, Images(got))
         Assert.Equal({"/scans/s1.tif", "/scans/s2.tif", "/scans/a1-new.tif", "/scans/a2.tif"}, Paths(got))
     End Sub

@@ -26,6 +26,14 @@ Public Class OtherChargesListTests
         got = New OtherChargesList(data).GetOtherCharge(fax.UID)
         Assert.Equal("Fax page", got.ItemName)
         Assert.Equal(2.0, got.DefaultPrice)
+        ' A comma culture still writes the price with a point.
+        Dim stamp As OtherChargesList = Nothing
+        Db.UnderCommaCulture(Sub() stamp = Add(data, "Stamp", "A stamp", 0.55))
+        Assert.Equal(0.55, New OtherChargesList(data).GetOtherCharge(stamp.UID).DefaultPrice)
+        stamp.DefaultPrice = 2.75
+        Db.UnderCommaCulture(Sub() stamp.Update(stamp))
+        Assert.Equal(2.75, New OtherChargesList(data).GetOtherCharge(stamp.UID).DefaultPrice)
+        stamp.Delete(stamp)
 
         got.Delete(got)
         Assert.Null(New OtherChargesList(data).GetOtherCharge(fax.UID))
@@ -42,7 +50,10 @@ Public Class OtherChargesListTests
         Assert.Equal("Fax2,Fax", Names(New OtherChargesList(data) With {.ItemDescription = "Fax a"}.Find("DefaultPrice", OtherChargesList.Direction.Descending)))
         Assert.Equal("Copy,Fax", Names(New OtherChargesList(data) With {.DefaultPrice = 1.25}.Find(" itemname ")))
         Assert.Equal("Fax", Names(New OtherChargesList(data) With {.ItemDescription = "Fax", .DefaultPrice = 1.25}.Find()))
-        Assert.Equal("Copy,Fax,Fax2", Names(New OtherChargesList(data).Find("ItemName")))
+        Db.UnderCommaCulture(Sub() Assert.Equal("Copy,Fax", Names(New OtherChargesList(data) With {.DefaultPrice = 1.25}.Find("ItemName"))))
+        Add(data, "Discount", "Ten off", -10)
+        Assert.Equal("Discount", Names(New OtherChargesList(data) With {.DefaultPrice = -10}.Find()))
+        Assert.Equal("Copy,Discount,Fax,Fax2", Names(New OtherChargesList(data).Find("ItemName")))
         Assert.Empty(New OtherChargesList(data) With {.ItemName = "Nothing here"}.Find())
         Assert.Throws(Of ArgumentException)(Function() New OtherChargesList(data).Find("ItemName; DROP TABLE x"))
     End Sub

@@ -37,7 +37,7 @@ Public Class SystemOptionsTests
             End If
         Next
         Assert.Equal(3003.25, options.CTRMinimumAmount)
-        options.Update()
+        Db.UnderCommaCulture(Sub() options.Update())
         AssertSame(options, New SystemOptions(data))
     End Sub
 End Class

@@ -66,7 +66,7 @@ Public Class TransactionTests
         Dim chk As Check = NewCheck(data, 1001, 150.25)
         Dim t As New Transaction(data) With {.Conductor = "A", .Customer = cust, .Company = NewCompany(data, "Acme"), .Maker = NewCompany(data, "Maker Co"),
             .CustomerBanks = NewAccount(data, cust, "First Bank", "555"), .Check = chk, .LocationID = "L1", .UserName = "ann", .TotalOtherCharge = 3.5, .DrawerID = "D1", .Printed = Transaction.PrintedStatus.Printed}
-        t.AddNew()
+        Db.UnderCommaCulture(Sub() t.AddNew())
         Dim charge As New OtherCharges(data) With {.TransactionID = t.TransactionID, .ItemName = "Stamp", .Quantity = 2, .PriceEach = 1.75}
         charge.AddNew()
         For Each back As Transaction In {t.GetTransaction(t.TransactionID), t.GetTransactionNoImages(t.TransactionID)}

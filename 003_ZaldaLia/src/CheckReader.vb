@@ -501,7 +501,8 @@ Public Class CheckReader
     End Function
 
     ''' <summary>
-    ''' Asks for DeviceInfo and reports not ready when the query returns a non-zero code.
+    ''' Asks for DeviceInfo and reports not ready when the query fails or returns a non-zero code,
+    ''' or when its reply shows an empty manual feeder.
     ''' </summary>
     Public Function IsScannerReady() As Boolean
         Try
@@ -521,11 +522,12 @@ Public Class CheckReader
                 intResult = MTMICRQueryInfo(strDeviceName & Chr(0), "DeviceInfo", strBuffer, intBuffer)
                 SetLastError(intResult)
             Catch ex As Exception
+                intResult = MICR_ST_UNKNOWN_ERROR
             End Try
 
             If intResult = 0 Then
                 'Get Paper Settings
-                If strResult.Contains("<ManualFeeder>EMPTY</ManualFeeder>") = True Then
+                If strBuffer.Contains("<ManualFeeder>EMPTY</ManualFeeder>") = True Then
                     Return False
                 Else
                     Return True
@@ -1042,7 +1044,7 @@ Public Class CheckReader
                 ' A check counts as read only when the raw MICR line is non-blank. Images alone do
                 ' not set success.
                 If Me.ReadType = ReadTypes.Check Then
-                    If udtTemp.RawMICRData.Trim = "" Then
+                    If Trim(udtTemp.RawMICRData) = "" Then
                         intResult = 1
                     Else
                         intResult = 0
@@ -1116,7 +1118,7 @@ Public Class CheckReader
                         FileClose(fileno)
                         ' The decoder picks TIF or JPG from the file contents, so every
                         ' ColorOptions setting goes through the same path.
-                        Dim tmpimg As Image = Image.FromFile(fileNoString)
+                        Dim tmpimg As Image = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(fileNoString)))
                         ' A failed delete is ignored so the decoded image is still returned.
                         If IO.File.Exists(fileNoString) Then
                             Try
@@ -1158,6 +1160,7 @@ Public Class CheckReader
         Try
             Dim regSubKey As Microsoft.Win32.RegistryKey = RootKey.OpenSubKey(SubKey, False)
             Dim x As Object = regSubKey.GetValue(KeyName)
+            regSubKey.Close()
             Return x
         Catch ex As Exception
             Return ""

@@ -969,9 +969,9 @@ Public Class Company
             End If
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
             ReDim arrResults(ds.Tables(0).Rows.Count - 1)
-            ' Neither the image bytes nor the three image paths are copied to the results, even
-            ' though the query selects every column. DummyMode is not read either, so results
-            ' keep DummyMode 0.
+            ' The image bytes are not copied to the results, even though the query selects every
+            ' column: their arrays are left empty, so Update keeps the stored images. DummyMode is
+            ' not read, so results keep DummyMode 0.
             For intCounter = 0 To ds.Tables(0).Rows.Count - 1
                 arrResults(intCounter) = New Company(data)
                 arrResults(intCounter).strUID = ds.Tables(0).Rows(intCounter).Item("CompanyID")
@@ -998,6 +998,12 @@ Public Class Company
                 arrResults(intCounter).dtLastUsed = CDate(ds.Tables(0).Rows(intCounter).Item("LastUsed"))
                 arrResults(intCounter).DefaultConductor = ds.Tables(0).Rows(intCounter).Item("DefaultConductor")
                 arrResults(intCounter).CompanyType = ds.Tables(0).Rows(intCounter).Item("CompanyType")
+                arrResults(intCounter).PicturePath = ds.Tables(0).Rows(intCounter).Item("PicturePath")
+                arrResults(intCounter).AdditionalImage1Path = ds.Tables(0).Rows(intCounter).Item("AddImage1Path")
+                arrResults(intCounter).AdditionalImage2Path = ds.Tables(0).Rows(intCounter).Item("AddImage2Path")
+                arrResults(intCounter).binPicArray = New Byte() {}
+                arrResults(intCounter).binImgArray1 = New Byte() {}
+                arrResults(intCounter).binImgArray2 = New Byte() {}
             Next
             Return arrResults
         Catch ex As Exception
@@ -1091,8 +1097,9 @@ Public Class Company
 
     ''' <summary>
     ''' Reads one record with a fixed column list that leaves out Picture, AddImage1 and AddImage2.
-    ''' The image arrays on the result stay Nothing, so its image properties return Nothing. The
-    ''' empty-UID and zero-row rules are the same as in GetCompany.
+    ''' The image arrays on the result are left empty, so its image properties return Nothing and
+    ''' Update keeps the stored images. The empty-UID and zero-row rules are the same as in
+    ''' GetCompany.
     ''' </summary>
     Public Function GetCompanyNoImages(ByVal strUID As String) As Company
         Try
@@ -1128,6 +1135,12 @@ Public Class Company
             objCompany.dtLastUsed = CDate(ds.Tables(0).Rows(0).Item("LastUsed"))
             objCompany.DefaultConductor = ds.Tables(0).Rows(0).Item("DefaultConductor")
             objCompany.CompanyType = ds.Tables(0).Rows(0).Item("CompanyType")
+            objCompany.PicturePath = ds.Tables(0).Rows(0).Item("PicturePath")
+            objCompany.AdditionalImage1Path = ds.Tables(0).Rows(0).Item("AddImage1Path")
+            objCompany.AdditionalImage2Path = ds.Tables(0).Rows(0).Item("AddImage2Path")
+            objCompany.binPicArray = New Byte() {}
+            objCompany.binImgArray1 = New Byte() {}
+            objCompany.binImgArray2 = New Byte() {}
             Return objCompany
         Catch ex As Exception
             Throw ex

@@ -597,8 +597,8 @@ Imports PeldaLin
                 strsql &= ",'" & rq(DefaultConductor) & "'"
                 strsql &= ",'" & rq(DefaultCheckType) & "'"
                 strsql &= ",'" & rq(RFID) & "'"
-                strsql &= "," & MaxDailyLimit & ""
-                strsql &= "," & Credit & ""
+                strsql &= "," & MaxDailyLimit.ToString(CultureInfo.InvariantCulture) & ""
+                strsql &= "," & Credit.ToString(CultureInfo.InvariantCulture) & ""
                 strsql &= ",'" & rq(AccountNumber) & "'"
                 strsql &= ",'" & rq(CellPhone) & "'"
                 strsql &= ",'" & rq(Email) & "'"
@@ -638,8 +638,8 @@ Imports PeldaLin
                 strsql &= ",'" & rq(DefaultConductor) & "'"
                 strsql &= ",'" & rq(DefaultCheckType) & "'"
                 strsql &= ",'" & rq(RFID) & "'"
-                strsql &= "," & MaxDailyLimit & ""
-                strsql &= "," & Credit & ""
+                strsql &= "," & MaxDailyLimit.ToString(CultureInfo.InvariantCulture) & ""
+                strsql &= "," & Credit.ToString(CultureInfo.InvariantCulture) & ""
                 strsql &= ",'" & rq(AccountNumber) & "'"
                 strsql &= ",'" & rq(CellPhone) & "'"
                 strsql &= ",'" & rq(Email) & "'"
@@ -710,8 +710,8 @@ Imports PeldaLin
                 strsql &= ",DefaultConductor = '" & rq(DefaultConductor) & "'"
                 strsql &= ",DefaultCheckType = '" & rq(DefaultCheckType) & "'"
                 strsql &= ",RFID = '" & rq(RFID) & "'"
-                strsql &= ",MaxDailyLimit = " & MaxDailyLimit & ""
-                strsql &= ",Credit = " & Credit & ""
+                strsql &= ",MaxDailyLimit = " & MaxDailyLimit.ToString(CultureInfo.InvariantCulture) & ""
+                strsql &= ",Credit = " & Credit.ToString(CultureInfo.InvariantCulture) & ""
                 strsql &= ",AccountNumber = '" & rq(AccountNumber) & "'"
                 strsql &= ",CustomerCell = '" & rq(CellPhone) & "'"
                 strsql &= ",CustomerEmail = '" & rq(Email) & "'"
@@ -749,8 +749,8 @@ Imports PeldaLin
                 strsql &= ",DefaultConductor = '" & rq(DefaultConductor) & "'"
                 strsql &= ",DefaultCheckType = '" & rq(DefaultCheckType) & "'"
                 strsql &= ",RFID = '" & rq(RFID) & "'"
-                strsql &= ",MaxDailyLimit = " & MaxDailyLimit & ""
-                strsql &= ",Credit = " & Credit & ""
+                strsql &= ",MaxDailyLimit = " & MaxDailyLimit.ToString(CultureInfo.InvariantCulture) & ""
+                strsql &= ",Credit = " & Credit.ToString(CultureInfo.InvariantCulture) & ""
                 strsql &= ",AccountNumber = '" & rq(AccountNumber) & "'"
                 strsql &= ",CustomerCell = '" & rq(CellPhone) & "'"
                 strsql &= ",CustomerEmail = '" & rq(Email) & "'"
@@ -1260,10 +1260,9 @@ Imports PeldaLin
     End Function
 
     ''' <summary>
-    ''' Loads the same data as GetCustomer but leaves out the three image columns and the three
-    ''' image path columns. The image byte arrays and the path properties therefore stay
-    ''' Nothing. Calling Update on such an object leaves the stored image bytes as they are,
-    ''' because AddPicture, AddImage and AddImage2 skip Nothing.
+    ''' Loads the same data as GetCustomer but leaves out the three image columns. The image byte
+    ''' arrays therefore stay Nothing. Calling Update on such an object leaves the stored image
+    ''' bytes as they are, because AddPicture, AddImage and AddImage2 skip Nothing.
     ''' </summary>
     Public Function GetCustomerNoImages(ByVal strUID As String) As Customer
         Dim objNotes As CustomerNotes
@@ -1271,7 +1270,7 @@ Imports PeldaLin
         Try
             Dim ds As DataSet
             Dim objCustomer As Customer
-            Dim strFields = "HomeLength, HomeOwnership, HomePayment, AccountNumber, CustomerCell, CustomerEmail, Notes, CustomerID,CompanyID,BankID,CustomerFirst,CustomerMI,CustomerLast,CustomerAddress1,CustomerAddress2,CustomerCity,CustomerState,CustomerZipCode,CustomerPhone,CustomerWork,IDNo,IDType,DOB,SSN,Active,CustomerType,DummyMode,Sex,IssuedBy,FeeTable,DLExpireDate,OFACVerified,DefaultConductor,DefaultCheckType,RFID,MaxDailyLimit,LastUsed,Credit"
+            Dim strFields = "HomeLength, HomeOwnership, HomePayment, AccountNumber, CustomerCell, CustomerEmail, Notes, CustomerID,CompanyID,BankID,CustomerFirst,CustomerMI,CustomerLast,CustomerAddress1,CustomerAddress2,CustomerCity,CustomerState,CustomerZipCode,CustomerPhone,CustomerWork,IDNo,IDType,DOB,SSN,Active,CustomerType,DummyMode,Sex,IssuedBy,FeeTable,DLExpireDate,OFACVerified,DefaultConductor,DefaultCheckType,RFID,MaxDailyLimit,LastUsed,Credit,PicturePath,AddImage1Path,AddImage2Path"
             Dim strsql As String
 
             objCustomer = New Customer(data)
@@ -1317,6 +1316,9 @@ Imports PeldaLin
             objCustomer.CustomerType = ds.Tables(0).Rows(0).Item("CustomerType")
             objCustomer.bOFACVerified = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("OFACVerified"))
             objCustomer.bActive = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("Active"))
+            objCustomer.PicturePath = ds.Tables(0).Rows(0).Item("PicturePath")
+            objCustomer.AdditionalImage1Path = ds.Tables(0).Rows(0).Item("AddImage1Path")
+            objCustomer.AdditionalImage2Path = ds.Tables(0).Rows(0).Item("AddImage2Path")
             objCustomer.DefaultConductor = ds.Tables(0).Rows(0).Item("DefaultConductor")
             objCustomer.DefaultCheckType = ds.Tables(0).Rows(0).Item("DefaultCheckType")
             objCustomer.RFID = ds.Tables(0).Rows(0).Item("RFID")

@@ -152,12 +152,11 @@ Imports System.Security.Cryptography
             strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.MakerID", MakerID, DataType.oString, True)
             strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.BankID", strBankID, DataType.oString, True)
             strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.AcctNo", strAcctNo, DataType.oString, True)
-            ' This overwrites the BankType property itself, so later calls on this same object
-            ' also return inactive accounts.
-            If IncludeInactive Then BankType = BankTypes.AllBanks
+            ' IncludeInactive widens this search only; the BankType property keeps its value.
+            Dim SearchType As BankTypes = If(IncludeInactive, BankTypes.AllBanks, BankType)
 
             ' AllBanks matches no case here, so no Active condition is added for it.
-            Select Case BankType
+            Select Case SearchType
                 Case BankTypes.ActiveOnly
                     strBase &= BuildSQLStatement(data.LoginInfo.DatabaseType, "CustBanks.Active", 1, DataType.oNumber)
                 Case BankTypes.InactiveOnly
@@ -223,8 +222,9 @@ Imports System.Security.Cryptography
                 db(i).BankID = d.Tables(0).Rows(i)("BankID")
                 db(i).AccountNumber = d.Tables(0).Rows(i)("AcctNo")
                 ' The row's Active value (1 or 0) is stored in BankType as ActiveOnly or
-                ' InactiveOnly. The Active property keeps its default of True.
+                ' InactiveOnly, and in the Active property.
                 db(i).BankType = d.Tables(0).Rows(i)("Active")
+                db(i).bActive = Convert.ToBoolean(d.Tables(0).Rows(i)("Active"))
                 db(i).Memo = d.Tables(0).Rows(i)("Memo")
                 db(i).dtLastUsed = d.Tables(0).Rows(i)("LastUsed")
                 db(i).MakerID = d.Tables(0).Rows(i)("MakerID")
@@ -260,6 +260,7 @@ Imports System.Security.Cryptography
             cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
             cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
             cb.BankType = d.Tables(0).Rows(0)("Active")
+            cb.bActive = Convert.ToBoolean(d.Tables(0).Rows(0)("Active"))
             cb.Memo = d.Tables(0).Rows(0)("Memo")
             cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
             cb.MakerID = d.Tables(0).Rows(0)("MakerID")
@@ -287,6 +288,7 @@ Imports System.Security.Cryptography
             cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
             cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
             cb.BankType = d.Tables(0).Rows(0)("Active")
+            cb.bActive = Convert.ToBoolean(d.Tables(0).Rows(0)("Active"))
             cb.Memo = d.Tables(0).Rows(0)("Memo")
             cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
             cb.MakerID = d.Tables(0).Rows(0)("MakerID")

@@ -102,7 +102,7 @@ Public Class DrawerEntries
             ' EntryAmount and EntryType go in unquoted as numbers, so EntryType is written as its
             ' integer value, 1 to 4. The date is formatted for the current database type.
             sSQL = sSQL & " VALUES('" & m_UID & "','" & rq(m_DrawerID) & "','" & ConvertToDateTime(data.LoginInfo.DatabaseType, m_EntryDate) & "'," & _
-                m_EntryAmount & "," & m_EntryType & ",'" & rq(m_TransactionID) & "','" & rq(m_Memo) & "')"
+                m_EntryAmount.ToString(CultureInfo.InvariantCulture) & "," & m_EntryType & ",'" & rq(m_TransactionID) & "','" & rq(m_Memo) & "')"
 
             Dim b As Boolean
 

@@ -136,7 +136,7 @@ Public Class Employer
             sSQL = sSQL & ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, StartDate) & "'"
             sSQL = sSQL & ",'" & rq(Position) & "'"
             sSQL = sSQL & ",'" & rq(Supervisor) & "'"
-            sSQL = sSQL & "," & Income & ""
+            sSQL = sSQL & "," & Income.ToString(CultureInfo.InvariantCulture) & ""
             sSQL = sSQL & ",'" & rq(PayFrequency) & "'"
             sSQL = sSQL & ",'" & rq(Notes) & "'"
             sSQL = sSQL & ")"
@@ -183,7 +183,7 @@ Public Class Employer
             sSQL = sSQL & ",StartDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, StartDate) & "'"
             sSQL = sSQL & ",Position = '" & rq(Position) & "'"
             sSQL = sSQL & ",Supervisor = '" & rq(Supervisor) & "'"
-            sSQL = sSQL & ",Income = " & Income & ""
+            sSQL = sSQL & ",Income = " & Income.ToString(CultureInfo.InvariantCulture) & ""
             sSQL = sSQL & ",PayFrequency = '" & rq(PayFrequency) & "'"
             sSQL = sSQL & ",Notes = '" & rq(Notes) & "'"
             ' UID is set only by AddNew or GetEmployer, so call one of them before Update.

@@ -365,7 +365,7 @@ Imports PeldaLin
             Dim strSQL As String
             Dim ds As DataSet
 
-            strSQL = "SELECT * FROM Fees WHERE FeeTableUID = '" & GetFeeTableID(strFeeTable) & "' AND " & dblAmount & " BETWEEN StartAmount AND EndAmount"
+            strSQL = "SELECT * FROM Fees WHERE FeeTableUID = '" & GetFeeTableID(strFeeTable) & "' AND " & dblAmount.ToString(CultureInfo.InvariantCulture) & " BETWEEN StartAmount AND EndAmount"
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
 
             If ds.Tables(0).Rows.Count = 0 Then
@@ -395,7 +395,7 @@ Imports PeldaLin
             strUID = xUID.ToString
 
             strSQL = "INSERT INTO Fees (FeeID, FeeTableUID, StartAmount, EndAmount, FeeAmount, AdditionalCharge, AutoRound, RoundType )"
-            strSQL &= " VALUES('" & strUID & "','" & strTableID & "'," & dblStartAmount & "," & dblEndAmount & ",'" & Replace(strFeeAmount, "'", "''") & "'," & dblAdditionalCharge & "," & intRound & "," & intRoundType & ")"
+            strSQL &= " VALUES('" & strUID & "','" & strTableID & "'," & dblStartAmount.ToString(CultureInfo.InvariantCulture) & "," & dblEndAmount.ToString(CultureInfo.InvariantCulture) & ",'" & Replace(strFeeAmount, "'", "''") & "'," & dblAdditionalCharge.ToString(CultureInfo.InvariantCulture) & "," & intRound & "," & intRoundType & ")"
             blnSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If blnSuccess = False Then
                 Throw data.LastDataError.GetException
@@ -417,7 +417,7 @@ Imports PeldaLin
         Dim strSQL As String
 
         Try
-            strSQL = "UPDATE Fees SET StartAmount = " & Fee.StartAmount & ", EndAmount = " & Fee.EndAmount & ", FeeAmount = '" & Replace(Fee.FeeAmount, "'", "''") & "', AdditionalCharge = " & dblAdditionalCharge & ", AutoRound = " & intRound & ", RoundType = " & intRoundType & " WHERE FeeID = '" & Replace(Fee.UID, "'", "''") & "'"
+            strSQL = "UPDATE Fees SET StartAmount = " & Fee.StartAmount.ToString(CultureInfo.InvariantCulture) & ", EndAmount = " & Fee.EndAmount.ToString(CultureInfo.InvariantCulture) & ", FeeAmount = '" & Replace(Fee.FeeAmount, "'", "''") & "', AdditionalCharge = " & dblAdditionalCharge.ToString(CultureInfo.InvariantCulture) & ", AutoRound = " & intRound & ", RoundType = " & intRoundType & " WHERE FeeID = '" & Replace(Fee.UID, "'", "''") & "'"
             blnSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If blnSuccess = False Then
                 Throw data.LastDataError.GetException
@@ -523,7 +523,7 @@ Imports PeldaLin
             fees = New Fee() {}
 
             strSQL = ""
-            If dblEndAmount <> 0 Then strSQL = "StartAmount >= " & dblStartAmount & " AND EndAmount <= " & dblEndAmount & " AND "
+            If dblEndAmount <> 0 Then strSQL = "StartAmount >= " & dblStartAmount.ToString(CultureInfo.InvariantCulture) & " AND EndAmount <= " & dblEndAmount.ToString(CultureInfo.InvariantCulture) & " AND "
             strSQL &= BuildSQLStatement(data.LoginInfo.DatabaseType, "FeeTableUID", GetFeeTableID(strFeeTable), DataType.oString)
             If strSQL.IndexOf("AND") <> -1 Then strSQL = strSQL.Substring(0, strSQL.LastIndexOf("AND") - 1)
 

@@ -73,36 +73,36 @@ Module Main
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, "=" & oProperty.ToString, DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, "=" & oProperty.ToString, DataType, ExactMatch)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, "=" & oProperty.ToString(CultureInfo.InvariantCulture), DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(eDataBaseType.SQL2005, FieldName, "=" & oProperty.ToString(CultureInfo.InvariantCulture), DataType, ExactMatch)
     End Function
 
 #Region "Build statements as per database type"
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(DatabaseVersion, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(DatabaseVersion, FieldName, "=" & oProperty.ToString, DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As Integer, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(DatabaseVersion, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(DatabaseVersion, FieldName, "=" & oProperty.ToString, DataType, ExactMatch)
     End Function
 
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType) As String
-        Return BuildSQLStatement(DatabaseVersion, FieldName, oProperty.ToString, DataType, False)
+        Return BuildSQLStatement(DatabaseVersion, FieldName, "=" & oProperty.ToString(CultureInfo.InvariantCulture), DataType, False)
     End Function
 
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As Double, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
-        Return BuildSQLStatement(DatabaseVersion, FieldName, oProperty.ToString, DataType, ExactMatch)
+        Return BuildSQLStatement(DatabaseVersion, FieldName, "=" & oProperty.ToString(CultureInfo.InvariantCulture), DataType, ExactMatch)
     End Function
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As String, ByVal DataType As DataType) As String
         Return BuildSQLStatement(DatabaseVersion, FieldName, oProperty, DataType, False)
@@ -316,6 +316,7 @@ Module Main
         Try
             Dim regkey As RegistryKey = RootKey.OpenSubKey(SubKey, False)
             Dim regvalue As Object = regkey.GetValue(KeyName)
+            regkey.Close()
             Return regvalue
         Catch ex As Exception
             Return ""

@@ -144,7 +144,7 @@ Public Class OtherCharges
                 uid = strUID
             End If
             sql = "INSERT INTO OtherCharges (UID, TransactionID, ItemName, ItemDescription, Quantity, PriceEa)"
-            sql += " VALUES('" & rq(uid) & "','" & rq(strTransID) & "','" & rq(strItemName) & "','" & rq(strItemDescription) & "'," & intQuantity & "," & dblPriceEach & ")"
+            sql += " VALUES('" & rq(uid) & "','" & rq(strTransID) & "','" & rq(strItemName) & "','" & rq(strItemDescription) & "'," & intQuantity & "," & dblPriceEach.ToString(CultureInfo.InvariantCulture) & ")"
             success = data.ExecuteNonQuery(data.GetConnectionString(), sql)
             If Not success Then
                 Throw data.LastDataError.GetException
@@ -160,7 +160,7 @@ Public Class OtherCharges
         Try
             Dim sql As String, success As Boolean
             sql = "UPDATE OtherCharges SET TransactionID = '" & rq(OtherCharges.strTransID) & "', ItemName = '" & rq(OtherCharges.strItemName) & _
-                  "', ItemDescription = '" & rq(OtherCharges.strItemDescription) & "', Quantity = " & OtherCharges.intQuantity & ", PriceEa = " & OtherCharges.dblPriceEach & _
+                  "', ItemDescription = '" & rq(OtherCharges.strItemDescription) & "', Quantity = " & OtherCharges.intQuantity & ", PriceEa = " & OtherCharges.dblPriceEach.ToString(CultureInfo.InvariantCulture) & _
                   " WHERE UID = '" & rq(OtherCharges.strUID) & "'"
             success = data.ExecuteNonQuery(data.GetConnectionString(), sql)
             If Not success Then

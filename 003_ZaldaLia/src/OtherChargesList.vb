@@ -191,7 +191,7 @@ Public Class OtherChargesList
             Dim strSQL As String
             strGUID = Guid.NewGuid.ToString
             strSQL = "INSERT INTO OtherChargesList (UID, ItemName, ItemDescription, DefaultPrice)"
-            strSQL = strSQL & " VALUES('" & strGUID & "','" & Replace(strItemName, "'", "''") & "','" & Replace(strItemDescription, "'", "''") & "'," & dblDefaultPrice & ")"
+            strSQL = strSQL & " VALUES('" & strGUID & "','" & Replace(strItemName, "'", "''") & "','" & Replace(strItemDescription, "'", "''") & "'," & dblDefaultPrice.ToString(CultureInfo.InvariantCulture) & ")"
             ok = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If Not ok Then Throw data.LastDataError.GetException
             ' UID is set only after the insert succeeds. A failed insert throws first and
@@ -215,7 +215,7 @@ Public Class OtherChargesList
             strSQL = "UPDATE OtherChargesList SET " _
              & "ItemName = '" & Replace(strItemName, "'", "''") _
              & "', ItemDescription = '" & Replace(strItemDescription, "'", "''") _
-             & "', DefaultPrice = " & dblDefaultPrice _
+             & "', DefaultPrice = " & dblDefaultPrice.ToString(CultureInfo.InvariantCulture) _
              & " WHERE UID = '" & Replace(OtherChargesList.UID, "'", "''") & "'"
             ok = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If Not ok Then Throw data.LastDataError.GetException

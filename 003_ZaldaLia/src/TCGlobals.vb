@@ -266,10 +266,10 @@ Imports MelvaLor.ErrorHandler
             strSql = "UPDATE SystemOptions SET " &
                      "ResetTransactions = " & Convert.ToInt16(bResetTransactions)
             strSql += ",AutoClearDays = " & intAutoClearDays
-            strSql += ",MaxAmount = " & dblMaxAmount
-            strSql += ",CTRMinimum = " & dblCTRMin
+            strSql += ",MaxAmount = " & dblMaxAmount.ToString(CultureInfo.InvariantCulture)
+            strSql += ",CTRMinimum = " & dblCTRMin.ToString(CultureInfo.InvariantCulture)
             strSql += ",CTRReminder = " & Convert.ToInt16(CTRReminder)
-            strSql += ",IRSMinimum = " & dblIRSMin
+            strSql += ",IRSMinimum = " & dblIRSMin.ToString(CultureInfo.InvariantCulture)
             strSql += ",WarnOnSEQ = " & Convert.ToInt16(bWarnOnSEQ)
             strSql += ",WarnOnDUP = " & Convert.ToInt16(bWarnOnDUP)
             strSql += ",SEQCount = " & Convert.ToInt16(intSEQCount)
@@ -291,13 +291,13 @@ Imports MelvaLor.ErrorHandler
 
             strSql += ",GetFingerprintForEachCheck = " & Convert.ToInt16(GetFingerprintForEachCheck)
             strSql += ",SuperimposeFingerPrintOnCheck = " & Convert.ToInt16(SuperimposeFingerPrintOnCheck)
-            strSql += ",MinimumFingerprintAmountToPrintOnCheck = " & Convert.ToDouble(MinimumFingerprintAmountToPrintOnCheck)
+            strSql += ",MinimumFingerprintAmountToPrintOnCheck = " & Convert.ToDouble(MinimumFingerprintAmountToPrintOnCheck).ToString(CultureInfo.InvariantCulture)
 
             strSql += ",BackupReminderDays = " & Convert.ToInt16(BackupReminderDays)
 
-            strSql += ",VerificationMultiplier = " & Convert.ToDouble(VerificationMultiplier)
+            strSql += ",VerificationMultiplier = " & Convert.ToDouble(VerificationMultiplier).ToString(CultureInfo.InvariantCulture)
 
-            strSql += ",ServiceTimeout = " & Convert.ToDouble(ServiceTimeout)
+            strSql += ",ServiceTimeout = " & Convert.ToDouble(ServiceTimeout).ToString(CultureInfo.InvariantCulture)
 
             strSql += ",OnlyCheckNationalDatabases = " & Convert.ToInt16(OnlyCheckNationalDatabases)
             strSql += ",SuperimposeSide = " & Convert.ToInt16(SuperimposeSide)
@@ -305,7 +305,7 @@ Imports MelvaLor.ErrorHandler
             strSql += ",AutoFeedDocument = " & Convert.ToInt16(AutoFeedDocument)
             strSql += ",PreloadData = " & Convert.ToInt16(PreloadData)
             strSql += ",AutoAddOnBarCodeScan = " & Convert.ToInt16(AutoAddOnBarCodeScan)
-            strSql += ",DefaultSalesTaxRate = " & DefaultSalesTaxRate
+            strSql += ",DefaultSalesTaxRate = " & DefaultSalesTaxRate.ToString(CultureInfo.InvariantCulture)
             strSql += ",DisableLoginScreen = " & Convert.ToInt16(DisableLoginScreen)
             strSql += ",CheckMakerResearchURL = '" & rq(CheckMakerResearchURL) & "'"
             strSql += ",CheckMakerResearchField = '" & rq(CheckMakerResearchField) & "'"
@@ -412,7 +412,7 @@ Imports MelvaLor.ErrorHandler
 
 
             Else
-                results = data.ExecuteNonQuery(data.GetConnectionString(), "INSERT INTO SystemOptions (CTRMinimum) VALUES(" & dblCTRMin & ")")
+                results = data.ExecuteNonQuery(data.GetConnectionString(), "INSERT INTO SystemOptions (CTRMinimum) VALUES(" & dblCTRMin.ToString(CultureInfo.InvariantCulture) & ")")
                 If Not results Then Throw data.LastDataError.GetException()
             End If
         Catch ex As Exception

@@ -155,7 +155,7 @@ Public Class Transaction
             SQL &= "," & bDummyMode & ""
             SQL &= ",'" & rq(strCheckGuardID) & "'"
             SQL &= ", '" & rq(strGroupID) & "'"
-            SQL &= "," & dblTotalOtherCharge & ""
+            SQL &= "," & dblTotalOtherCharge.ToString(CultureInfo.InvariantCulture) & ""
             SQL &= "," & intTransactionNo & ""
             SQL &= ",'" & rq(strConductor) & "'"
             SQL &= ")"
@@ -192,7 +192,7 @@ Public Class Transaction
                     "', TransDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, dtTransDate) & _
                     "', CheckGuardID = '" & rq(strCheckGuardID) & _
                     "', GroupID = '" & rq(strGroupID) & _
-                    "', OtherAmount = " & dblTotalOtherCharge & _
+                    "', OtherAmount = " & dblTotalOtherCharge.ToString(CultureInfo.InvariantCulture) & _
                     ", TransactionNo = " & intTransactionNo & _
                     ", Conductor = '" & rq(strConductor) & _
                     "' WHERE TransID = '" & rq(strUID) & "'"
@@ -211,7 +211,7 @@ Public Class Transaction
                     "', TransDate = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, dtTransDate) & _
                     "', CheckGuardID = '" & rq(strCheckGuardID) & _
                     "', GroupID = '" & rq(strGroupID) & _
-                    "', OtherAmount = " & dblTotalOtherCharge & _
+                    "', OtherAmount = " & dblTotalOtherCharge.ToString(CultureInfo.InvariantCulture) & _
                     ", TransactionNo = " & intTransactionNo & _
                     ", Conductor = '" & rq(strConductor) & _
                     "' WHERE TransID = '" & rq(strUID) & "'"
