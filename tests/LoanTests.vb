@@ -38,6 +38,21 @@ Public Class LoanTests
     End Sub
 
     <Fact>
+    Public Sub TwoClerksAddingAtOnceGetDifferentNumbers()
+        Dim data = Db.Connect("Loans")
+        Dim numbers As New Concurrent.ConcurrentBag(Of Integer)
+        Dim clerk = Sub()
+                        For i As Integer = 1 To 100
+                            Dim l As New Loan(data) With {.LocationID = "L1", .CustomerUID = "C1"}
+                            l.AddNew()
+                            numbers.Add(l.TransactionNumber)
+                        Next
+                    End Sub
+        Task.WaitAll(Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning), Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning))
+        Assert.Equal(Enumerable.Range(1000, 200), numbers.OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
     Public Sub UpdateWritesStatusNotesAndImages()
         Dim data = Db.Connect("Loans")
         Dim l = NewLoan(data, "L1", "C1", 100)

@@ -341,8 +341,8 @@ Public Class Loan
             End If
 
             ' Any TransactionNumber set by the caller is replaced. The number is MAX+1 within
-            ' this LocationID.
-            TransactionNumber = GetNextTransactionNumber()
+            ' this LocationID, worked out in the same statement as the insert, so two clerks at
+            ' one location cannot both take the same one.
             strSQL = ""
             strSQL += "INSERT INTO Loans ("
             strSQL += "UID"
@@ -379,7 +379,7 @@ Public Class Loan
             strSQL += ",TransactionNo"
             strSQL += ")"
             ' The generated Guid is inserted as is. Every other text value goes through rq.
-            strSQL += " VALUES('" & newUID & "'"
+            strSQL += " SELECT '" & newUID & "'"
             strSQL += ",'" & rq(LocationID) & "'"
             strSQL += ",'" & rq(CustomerUID) & "'"
             strSQL += ",'" & rq(CustomerEmployerUID) & "'"
@@ -409,10 +409,15 @@ Public Class Loan
             strSQL += ",'" & rq(CheckImageS2Path) & "'"
             strSQL += ",'" & rq(AdditionalImage1Path) & "'"
             strSQL += ",'" & rq(AdditionalImage2Path) & "'"
-            strSQL += "," & TransactionNumber & ""
-            strSQL += ")"
-            bln = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
+            strSQL += ",COALESCE(MAX(TransactionNo) + 1, 1000)"
+            strSQL += " FROM Loans WHERE LocationID = '" & rq(LocationID) & "'"
+            ' Two clerks adding at once can deadlock on the number; the one the server stops runs
+            ' the insert again.
+            Do
+                bln = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
+            Loop Until bln OrElse Not data.LastDataError.GetException.Message.ToLower.Contains("deadlock")
             If Not bln Then Throw (data.LastDataError.GetException)
+            TransactionNumber = data.ExecuteDataset(data.GetConnectionString(), "SELECT TransactionNo FROM Loans WHERE UID = @UID", "DefaultDataSetName", 0, 0, "Default", "@UID", newUID).Tables(0).Rows(0)(0)
 
             ' UID must be set before the image helpers run, because each of them updates the
             ' new row by UID.

@@ -112,8 +112,6 @@ Public Class Transaction
                 strGroupID = strNewUID
             End If
 
-            intTransactionNo = GetNextTransactionNumber()
-
             Dim SQL As String = "INSERT INTO Transactions("
             SQL &= "TransID"
             SQL &= ",LocationID"
@@ -135,7 +133,9 @@ Public Class Transaction
             SQL &= ",TransactionNo"
             SQL &= ",Conductor"
             SQL &= ")"
-            SQL &= " VALUES('" & rq(strNewUID) & "'"
+            ' The number is worked out in the same statement as the insert, so two clerks at one
+            ' location cannot both take the same one.
+            SQL &= " SELECT '" & rq(strNewUID) & "'"
             SQL &= ",'" & rq(strLocationID) & "'"
             SQL &= ",'" & rq(Customer?.UID) & "'"
             SQL &= ",'" & rq(oCustomerBanks?.UID) & "'"
@@ -156,18 +156,23 @@ Public Class Transaction
             SQL &= ",'" & rq(strCheckGuardID) & "'"
             SQL &= ", '" & rq(strGroupID) & "'"
             SQL &= "," & dblTotalOtherCharge.ToString(CultureInfo.InvariantCulture) & ""
-            SQL &= "," & intTransactionNo & ""
+            SQL &= ",COALESCE(MAX(TransactionNo) + 1, 1000)"
             SQL &= ",'" & rq(strConductor) & "'"
-            SQL &= ")"
+            SQL &= " FROM Transactions WHERE LocationID = '" & rq(strLocationID) & "'"
 
             Dim bSuccessful As Boolean
-            bSuccessful = data.ExecuteNonQuery(data.GetConnectionString(), SQL)
+            ' Two clerks adding at once can deadlock on the number; the one the server stops runs
+            ' the insert again.
+            Do
+                bSuccessful = data.ExecuteNonQuery(data.GetConnectionString(), SQL)
+            Loop Until bSuccessful OrElse Not data.LastDataError.GetException.Message.ToLower.Contains("deadlock")
 
             If bSuccessful = False Then
                 Throw data.LastDataError.GetException
             End If
 
             strUID = strNewUID
+            intTransactionNo = GetTransactionNo(strNewUID)
         Catch ex As Exception
             Throw ex
         End Try
