@@ -39,6 +39,12 @@ Public Class CheckTests
         Dim bare As Check = c.GetCheckNoImages(c.UID)
         Assert.Equal(expected, Fields(bare))
         Assert.All(Images(bare), Sub(i) Assert.Null(i))
+        ' Saved from a read without images, the check keeps its images and their paths.
+        bare.Memo = "rent, May"
+        bare.Update()
+        back = c.GetCheck(c.UID)
+        Assert.Equal({"rent, May", "s1", "s2", "b1", "b2", "a1", "a2"}, {back.Memo}.Concat(Paths(back)))
+        Assert.All(Images(back), Sub(i) Assert.Equal(New Size(8, 8), i.Size))
         Assert.Null(c.GetCheck("none"))
         Assert.Null(c.GetCheckNoImages("none"))
     End Sub

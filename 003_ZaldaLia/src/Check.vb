@@ -795,7 +795,7 @@ Public Class Check
             Dim Item As New Check(data)
 
             Dim strFields As String
-            strFields = "Checks.CheckID,Checks.TransID,CheckNo,Checks.TransDate,TransAmount,TransFee,TotalAmount,RawMICR,Memo,Checks.DummyMode,FeeExpected,FeeCharged,Checks.LocationID,CheckType,CheckDate"
+            strFields = "Checks.CheckID,Checks.TransID,CheckNo,Checks.TransDate,TransAmount,TransFee,TotalAmount,RawMICR,Memo,Checks.DummyMode,FeeExpected,FeeCharged,Checks.LocationID,CheckType,CheckDate,CheckImageS1Path,CheckImageS2Path,BadCheckImageS1Path,BadCheckImageS2Path,AddImage1Path,AddImage2Path"
 
             Dim strSQL As String
             strSQL = "SELECT TOP 1 " & strFields & " FROM Checks WHERE Checks.CheckID = '" & rq(UID) & "'"
@@ -826,6 +826,19 @@ Public Class Check
             Item.LocationID = CStr(ds.Tables(0).Rows(0)("LocationID"))
             Item.strCheckType = CStr(ds.Tables(0).Rows(0)("CheckType"))
             Item.CheckDate = CDate(ds.Tables(0).Rows(0)("CheckDate"))
+            Item.CheckImageS1Path = CStr(ds.Tables(0).Rows(0)("CheckImageS1Path"))
+            Item.CheckImageS2Path = CStr(ds.Tables(0).Rows(0)("CheckImageS2Path"))
+            Item.BadCheckImageS1Path = CStr(ds.Tables(0).Rows(0)("BadCheckImageS1Path"))
+            Item.BadCheckImageS2Path = CStr(ds.Tables(0).Rows(0)("BadCheckImageS2Path"))
+            Item.AdditionalImage1Path = CStr(ds.Tables(0).Rows(0)("AddImage1Path"))
+            Item.AdditionalImage2Path = CStr(ds.Tables(0).Rows(0)("AddImage2Path"))
+            ' The image arrays are left empty, not Nothing, so Update keeps the stored images.
+            Item.binPicArray = New Byte() {}
+            Item.binPicArray2 = New Byte() {}
+            Item.binBadPicArray = New Byte() {}
+            Item.binBadPicArray2 = New Byte() {}
+            Item.binAddImageArray = New Byte() {}
+            Item.binAddImageArray2 = New Byte() {}
 
             Return Item
 
