@@ -52,6 +52,21 @@ Public Module Db
     End Sub
 
     ''' <summary>
+    ''' Two clerks at once, each adding 100 records through add, which gives the number the record got;
+    ''' all the numbers, in order.
+    ''' </summary>
+    Public Function NumbersOfTwoClerks(ByVal add As Func(Of Integer)) As Integer()
+        Dim numbers As New Concurrent.ConcurrentBag(Of Integer)
+        Dim clerk = Sub()
+                        For i As Integer = 1 To 100
+                            numbers.Add(add())
+                        Next
+                    End Sub
+        Task.WaitAll(Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning), Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning))
+        Return numbers.OrderBy(Function(n) n).ToArray()
+    End Function
+
+    ''' <summary>
     ''' A real image for the image properties: a square of one colour.
     ''' </summary>
     Public Function Picture(ByVal colour As Color, Optional ByVal size As Integer = 8) As Bitmap

@@ -40,16 +40,11 @@ Public Class LoanTests
     <Fact>
     Public Sub TwoClerksAddingAtOnceGetDifferentNumbers()
         Dim data = Db.Connect("Loans")
-        Dim numbers As New Concurrent.ConcurrentBag(Of Integer)
-        Dim clerk = Sub()
-                        For i As Integer = 1 To 100
-                            Dim l As New Loan(data) With {.LocationID = "L1", .CustomerUID = "C1"}
-                            l.AddNew()
-                            numbers.Add(l.TransactionNumber)
-                        Next
-                    End Sub
-        Task.WaitAll(Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning), Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning))
-        Assert.Equal(Enumerable.Range(1000, 200), numbers.OrderBy(Function(n) n))
+        Assert.Equal(Enumerable.Range(1000, 200), Db.NumbersOfTwoClerks(Function()
+                                                                            Dim l As New Loan(data) With {.LocationID = "L1", .CustomerUID = "C1"}
+                                                                            l.AddNew()
+                                                                            Return l.TransactionNumber
+                                                                        End Function))
     End Sub
 
     <Fact>

@@ -62,16 +62,11 @@ Public Class TransactionTests
     <Fact>
     Public Sub TwoClerksAddingAtOnceGetDifferentNumbers()
         Dim data As PeldaLinHelper = Db.Connect(Tables)
-        Dim numbers As New Concurrent.ConcurrentBag(Of Integer)
-        Dim clerk = Sub()
-                        For i As Integer = 1 To 100
-                            Dim t As New Transaction(data) With {.LocationID = "L1", .UserName = "clerk"}
-                            t.AddNew()
-                            numbers.Add(t.TransactionNumber)
-                        Next
-                    End Sub
-        Task.WaitAll(Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning), Task.Factory.StartNew(clerk, TaskCreationOptions.LongRunning))
-        Assert.Equal(Enumerable.Range(1000, 200), numbers.OrderBy(Function(n) n))
+        Assert.Equal(Enumerable.Range(1000, 200), Db.NumbersOfTwoClerks(Function()
+                                                                            Dim t As New Transaction(data) With {.LocationID = "L1", .UserName = "clerk"}
+                                                                            t.AddNew()
+                                                                            Return t.TransactionNumber
+                                                                        End Function))
     End Sub
 
     <Fact>
