@@ -353,8 +353,8 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteScalar(ByVal connstr As String, ByVal sql As String) As Object
-        Dim objCmd
-        Dim objConn As Object
+        Dim objCmd = Nothing
+        Dim objConn As Object = Nothing
         Try
             sql = Me.ConvertSQLSyntax(sql)
 
@@ -407,8 +407,8 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteCommand(ByVal connstr As String, ByVal sql As String) As Object
-        Dim objCmd
-        Dim objConn As Object
+        Dim objCmd = Nothing
+        Dim objConn As Object = Nothing
         Try
             sql = Me.ConvertSQLSyntax(sql)
             Dim objPr
@@ -476,8 +476,8 @@ Public Class PeldaLinHelper
     ''' Creation date: 4-5-2005
     ''' </remarks>
     Public Function ExecuteBinaryInsert(ByVal connstr As String, ByVal sql As String, ByVal variable As String, ByVal data() As Byte) As Object
-        Dim objCmd
-        Dim objConn As Object
+        Dim objCmd = Nothing
+        Dim objConn As Object = Nothing
         Try
             sql = Me.ConvertSQLSyntax(sql)
             Dim objPr
