@@ -507,14 +507,12 @@ Public Class CheckReader
     Public Function IsScannerReady() As Boolean
         Try
             Dim strBuffer As String
-            Dim strResult As String
             Dim intBuffer As Integer
             Dim intResult As Integer
 
             intBuffer = 1024
             strBuffer = StrDup(1024, Chr(0))
             intResult = 0
-            strResult = ""
 
             Try
                 ' Only this call appends Chr(0) to the device name. The other queries pass
