@@ -63,7 +63,7 @@ Public Class PeldaLinHelper
     End Structure
 
 
-    Private enumLoginInfo As eLoginInfo
+    Private udtLoginInfo As eLoginInfo
     Private intDataBaseType As Integer
     Private intCommandTimeOut As Integer
     Private oLastDataError As DataError
@@ -74,10 +74,10 @@ Public Class PeldaLinHelper
     ''' </summary>
     Public Property LoginInfo() As eLoginInfo
         Get
-            Return enumLoginInfo
+            Return udtLoginInfo
         End Get
         Set(ByVal Value As eLoginInfo)
-            enumLoginInfo = Value
+            udtLoginInfo = Value
         End Set
     End Property
 
@@ -129,25 +129,25 @@ Public Class PeldaLinHelper
     ''' End if
     ''' </example>
     Public Function TestConnection() As Boolean
-        Dim ss As String = GetConnectionString()
+        Dim connstr As String = GetConnectionString()
         Dim oConn
         ' The provider is chosen from LoginInfo.DatabaseType, not from the DataBaseType
         ' property. The same rule holds in every Execute method.
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.MYSQL
-                oConn = New MySql.Data.MySqlClient.MySqlConnection(ss)
+                oConn = New MySql.Data.MySqlClient.MySqlConnection(connstr)
             Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
-                oConn = New OleDb.OleDbConnection(ss)
+                oConn = New OleDb.OleDbConnection(connstr)
             Case eDataBaseType.ORACLE
-                oConn = New OleDb.OleDbConnection(ss)
+                oConn = New OleDb.OleDbConnection(connstr)
             Case Else
                 ' SQL Server only. Pooling is turned off so Open must make a new physical
                 ' connection instead of reusing a pooled one. The command timeout doubles as
                 ' the connect timeout: with the default 30 this appends
                 ' ";pooling=false;Connection Timeout=30;". The leading ";" is needed because
                 ' the SQL Server strings end without one.
-                ss = ss & ";pooling=false;Connection Timeout=" & intCommandTimeOut & ";"
-                oConn = New SqlClient.SqlConnection(ss)
+                connstr = connstr & ";pooling=false;Connection Timeout=" & intCommandTimeOut & ";"
+                oConn = New SqlClient.SqlConnection(connstr)
         End Select
 
         Try
@@ -185,7 +185,7 @@ Public Class PeldaLinHelper
         sql = Me.ConvertSQLSyntax(sql)
         Dim objConn As Object
         Dim oAdapter
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                 Dim Con As New OleDb.OleDbConnection(connstr)
                 oAdapter = New OleDb.OleDbDataAdapter(sql, Con)
@@ -217,7 +217,7 @@ Public Class PeldaLinHelper
         Try
             ' MySQL's text protocol escapes values with backslashes, which NO_BACKSLASH_ESCAPES
             ' reads as plain text; a prepared statement sends them apart from the SQL.
-            If Parameters.Length > 0 And enumLoginInfo.DatabaseType = eDataBaseType.MYSQL Then
+            If Parameters.Length > 0 And udtLoginInfo.DatabaseType = eDataBaseType.MYSQL Then
                 objConn.Open()
                 oAdapter.SelectCommand.Prepare()
             End If
@@ -245,7 +245,7 @@ Public Class PeldaLinHelper
         Dim objCmd
         Dim objConn As Object
 
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                 objConn = New OleDb.OleDbConnection(connstr)
                 objCmd = New OleDb.OleDbCommand(sql, objConn)
@@ -306,7 +306,7 @@ Public Class PeldaLinHelper
         Dim objCmd
         Dim objConn As Object
 
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                 objConn = New OleDb.OleDbConnection(connstr)
                 objCmd = New OleDb.OleDbCommand(sql, objConn)
@@ -358,7 +358,7 @@ Public Class PeldaLinHelper
         Try
             sql = Me.ConvertSQLSyntax(sql)
 
-            Select Case enumLoginInfo.DatabaseType
+            Select Case udtLoginInfo.DatabaseType
                 Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                     objConn = New OleDb.OleDbConnection(connstr)
                     objCmd = New OleDb.OleDbCommand(sql, objConn)
@@ -413,23 +413,19 @@ Public Class PeldaLinHelper
             sql = Me.ConvertSQLSyntax(sql)
             Dim objPr
 
-            Select Case enumLoginInfo.DatabaseType
+            Select Case udtLoginInfo.DatabaseType
                 Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                     objConn = New OleDb.OleDbConnection(connstr)
                     objCmd = New OleDb.OleDbCommand
-                    objPr = New OleDb.OleDbParameter
                 Case eDataBaseType.ORACLE
                     objConn = New OleDb.OleDbConnection(connstr)
                     objCmd = New OleDb.OleDbCommand
-                    objPr = New OleDb.OleDbParameter
                 Case eDataBaseType.MYSQL
                     objConn = New MySql.Data.MySqlClient.MySqlConnection(connstr)
                     objCmd = New MySql.Data.MySqlClient.MySqlCommand
-                    objPr = New MySql.Data.MySqlClient.MySqlParameter
                 Case Else
                     objConn = New SqlClient.SqlConnection(connstr)
                     objCmd = New SqlClient.SqlCommand
-                    objPr = New SqlClient.SqlParameter
             End Select
 
             objConn.Open()
@@ -440,9 +436,8 @@ Public Class PeldaLinHelper
             objCmd.CommandType = CommandType.StoredProcedure
             objCmd.CommandTimeout = intCommandTimeOut
 
-            ' The parameter returned by Add replaces the one built in the Select Case. It is
-            ' the procedure's RETURN value, so the procedure must end with RETURN(@Error) or
-            ' similar.
+            ' The parameter is the procedure's RETURN value, so the procedure must end with
+            ' RETURN(@Error) or similar.
             objPr = objCmd.Parameters.Add("@Return", SqlDbType.Int)
             objPr.Direction = ParameterDirection.ReturnValue
             objCmd.ExecuteNonQuery()
@@ -482,7 +477,7 @@ Public Class PeldaLinHelper
             sql = Me.ConvertSQLSyntax(sql)
             Dim objPr
 
-            Select Case enumLoginInfo.DatabaseType
+            Select Case udtLoginInfo.DatabaseType
                 Case eDataBaseType.MSACCESS, eDataBaseType.ACCESS2K7
                     objConn = New System.Data.OleDb.OleDbConnection(connstr)
                     objCmd = New System.Data.OleDb.OleDbCommand(sql, objConn)
@@ -508,7 +503,7 @@ Public Class PeldaLinHelper
             objCmd.Parameters.add(objPr)
             objConn.Open()
             ' Sent as a prepared statement on MySQL, for the reason given in ExecuteDataset.
-            If enumLoginInfo.DatabaseType = eDataBaseType.MYSQL Then objCmd.Prepare()
+            If udtLoginInfo.DatabaseType = eDataBaseType.MYSQL Then objCmd.Prepare()
             objCmd.CommandTimeout = intCommandTimeOut
             objCmd.ExecuteNonQuery()
             objCmd.Dispose()
@@ -534,34 +529,34 @@ Public Class PeldaLinHelper
     ''' -Added serverport parameter option for MySQL using LoginInfo.ServerPort()
     ''' </remarks>
     Public Function GetConnectionString() As String
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.SQL2K
                 ' The Boolean is concatenated as text, giving "Trusted_Connection=True" or
                 ' "Trusted_Connection=False". When it is True, SqlClient uses Windows
                 ' authentication and ignores User ID and Password.
-                Return "server=" & enumLoginInfo.Server & "; User ID=" & enumLoginInfo.UserName & "; Password=" & enumLoginInfo.Password & "; database=" & enumLoginInfo.Database & "; Trusted_Connection=" & enumLoginInfo.UseTrustedConnection
+                Return "server=" & udtLoginInfo.Server & "; User ID=" & udtLoginInfo.UserName & "; Password=" & udtLoginInfo.Password & "; database=" & udtLoginInfo.Database & "; Trusted_Connection=" & udtLoginInfo.UseTrustedConnection
             Case eDataBaseType.SQL2005, eDataBaseType.SQL2008
-                Return "Data Source=" & enumLoginInfo.Server & ";Initial Catalog=" & enumLoginInfo.Database & ";User ID=" & enumLoginInfo.UserName & ";Password=" & enumLoginInfo.Password & "; Trusted_Connection = " & enumLoginInfo.UseTrustedConnection
+                Return "Data Source=" & udtLoginInfo.Server & ";Initial Catalog=" & udtLoginInfo.Database & ";User ID=" & udtLoginInfo.UserName & ";Password=" & udtLoginInfo.Password & "; Trusted_Connection = " & udtLoginInfo.UseTrustedConnection
             Case eDataBaseType.MSACCESS
                 ' For Access, Database holds the path of the database file and Server is not
                 ' used.
-                Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & enumLoginInfo.Database & ";User Id=" & enumLoginInfo.UserName & ";Password=" & enumLoginInfo.Password & ";"
+                Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & udtLoginInfo.Database & ";User Id=" & udtLoginInfo.UserName & ";Password=" & udtLoginInfo.Password & ";"
             Case eDataBaseType.ORACLE
-                If enumLoginInfo.UseTrustedConnection Then
-                    Return "Provider=msdaora;Data Source=" & enumLoginInfo.Server & ";Persist Security Info=False;Integrated Security=Yes;"
+                If udtLoginInfo.UseTrustedConnection Then
+                    Return "Provider=msdaora;Data Source=" & udtLoginInfo.Server & ";Persist Security Info=False;Integrated Security=Yes;"
                 Else
-                    Return "Provider=msdaora;Data Source=" & enumLoginInfo.Server & ";User Id=" & enumLoginInfo.UserName & ";Password=" & enumLoginInfo.Password & ";"
+                    Return "Provider=msdaora;Data Source=" & udtLoginInfo.Server & ";User Id=" & udtLoginInfo.UserName & ";Password=" & udtLoginInfo.Password & ";"
                 End If
             Case eDataBaseType.MYSQL
                 ' Port 0 means no Port key is written, so the connector uses its default port.
-                If enumLoginInfo.ServerPort = 0 Then
-                    Return "Server=" & enumLoginInfo.Server & ";Database=" & enumLoginInfo.Database & ";Uid=" & enumLoginInfo.UserName & ";Pwd=" & enumLoginInfo.Password & ";"
+                If udtLoginInfo.ServerPort = 0 Then
+                    Return "Server=" & udtLoginInfo.Server & ";Database=" & udtLoginInfo.Database & ";Uid=" & udtLoginInfo.UserName & ";Pwd=" & udtLoginInfo.Password & ";"
                 Else
-                    Return "Server=" & enumLoginInfo.Server & ";Port=" & enumLoginInfo.ServerPort & ";Database=" & enumLoginInfo.Database & ";Uid=" & enumLoginInfo.UserName & ";Pwd=" & enumLoginInfo.Password & ";"
+                    Return "Server=" & udtLoginInfo.Server & ";Port=" & udtLoginInfo.ServerPort & ";Database=" & udtLoginInfo.Database & ";Uid=" & udtLoginInfo.UserName & ";Pwd=" & udtLoginInfo.Password & ";"
                 End If
             Case eDataBaseType.ACCESS2K7
                 ' The ACE string carries no user name or password, whatever LoginInfo holds.
-                Return "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & enumLoginInfo.Database & ";Persist Security Info=False;"
+                Return "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & udtLoginInfo.Database & ";Persist Security Info=False;"
             Case Else
                 ' Any other type gives an empty connection string, and opening a connection
                 ' with it fails.
@@ -632,7 +627,7 @@ Public Class PeldaLinHelper
     ''' <param name="sql">SQL statement to transcode</param>
     ''' <returns>The SQL string in MySQL syntax, if in MySQL datbase mode</returns>
     Private Function ConvertSQLSyntax(ByVal sql As String) As String
-        Select Case enumLoginInfo.DatabaseType
+        Select Case udtLoginInfo.DatabaseType
             Case eDataBaseType.MYSQL
                 ''  Transform TOP statement to LIMIT
                 ''  Example: SELECT TOP 4 NAME, PHONE FROM CUSTOMER 
