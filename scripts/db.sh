@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts MariaDB, which stands in for SQL Server here, on 127.0.0.1 with its own data folder,
-# creates the database and its user and loads 003_ZaldaLia/sql/schema.sql. Safe to run again.
+# creates the database and its user and loads ZaldaLia/sql/schema.sql. Safe to run again.
 # Settings (environment, with defaults): ZALDALIA_DB_PORT 3307, ZALDALIA_DB_NAME zaldalia,
 # ZALDALIA_DB_USER zaldalia, ZALDALIA_DB_PASSWORD zaldalia, ZALDALIA_DB_DIR <repo>/.mariadb
 set -euo pipefail
@@ -43,5 +43,5 @@ CREATE USER IF NOT EXISTS '$user'@'localhost' IDENTIFIED BY '$password';
 GRANT ALL ON \`$name\`.* TO '$user'@'127.0.0.1';
 GRANT ALL ON \`$name\`.* TO '$user'@'localhost';
 SQL
-mariadb --no-defaults --socket="$sock" -uroot "$name" <"$root/003_ZaldaLia/sql/schema.sql"
+mariadb --no-defaults --socket="$sock" -uroot "$name" <"$root/ZaldaLia/sql/schema.sql"
 echo "MariaDB on 127.0.0.1:$port, database $name"
