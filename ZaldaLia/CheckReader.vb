@@ -118,7 +118,7 @@ Public Class CheckReader
     Dim m_FrontStyle As CheckReader.EndorsementStyles
     Dim m_PrintRate As Integer = 100
     Dim strDeviceName As String = ""
-    Dim intResult As Integer = 1
+    Dim intResult As Integer = Results.Failed
     Dim MyOptions As String = ""
     ''' <summary>
     ''' Updated by most device calls, but not by the option-setting calls in ProcessDocument.
@@ -127,150 +127,149 @@ Public Class CheckReader
     Property LastErrorString As String = ""
 
     ''' <summary>
-    ''' Maps the MICR_ST_ codes above by value, so the two lists must change together. Any code
-    ''' outside the table returns "Unknown Error.".
+    ''' Maps the MICR_ST_ codes above by name. Any code outside the table returns "Unknown Error.".
     ''' </summary>
     Private Function GetErrorCodeDescription(ErrorCode As Integer)
         Select Case ErrorCode 'Now let's see what type of error code we got (if any!) and display it.
-            Case 0
+            Case MICR_ST_OK
                 Return "Success"
-            Case 1
+            Case MICR_ST_UNKNOWN_ERROR
                 Return "Unknown Error"
-            Case 2
+            Case MICR_ST_BAD_PARAMETER
                 Return "Bad Parameter"
-            Case 3
+            Case MICR_ST_PENDING
                 Return "Operation Pending"
-            Case 4
+            Case MICR_ST_FAILED
                 Return "Operation Failed"
-            Case 5
+            Case MICR_ST_OVERFLOW
                 Return "OverFlow"
-            Case 6
+            Case MICR_ST_DEVICE_NOT_FOUND
                 Return "Device Not Found"
-            Case 7
+            Case MICR_ST_ACCESS_DENIED
                 Return "Access Denied"
-            Case 8
+            Case MICR_ST_DEVICE_NOT_RESPONDING
                 Return "Device Not Responding"
-            Case 9
+            Case MICR_ST_DEVICE_NOT_READY
                 Return "Device Not Ready"
-            Case 10
+            Case MICR_ST_HOPPER_EMPTY
                 Return "Hopper Empty"
-            Case 11
+            Case MICR_ST_FILE_COPY_ERROR
                 Return "Error Copying File"
-            Case 12
+            Case MICR_ST_DEVICE_PROCESS_ERROR
                 Return "Error Reading Check"
-            Case 13
+            Case MICR_ST_IMAGE_NOT_SPECIFIED
                 Return "No Images Specified"
-            Case 14
+            Case MICR_ST_IMAGE_NOT_FOUND
                 Return "No Image Found"
-            Case 15
+            Case MICR_ST_NO_CHECKS_PRESENT
                 Return "No Checks to Process"
-            Case 16
+            Case MICR_ST_NOT_ENOUGH_MEMORY
                 Return "Not Enough Memory"
-            Case 17
+            Case MICR_ST_KEY_NOT_FOUND
                 Return "Key not found"
-            Case 18
+            Case MICR_ST_SECTION_NOT_FOUND
                 Return "Section not found"
-            Case 19
+            Case MICR_ST_INVALID_SECTION
                 Return "Invalid Section"
-            Case 20
+            Case MICR_ST_INVALID_DATA
                 Return "Invalid data"
-            Case 21
+            Case MICR_ST_FUNCTION_NOT_SUPPORTED
                 Return "Function not supported"
-            Case 22
+            Case MICR_ST_MEMORY_ALLOCATION_PROBLEM
                 Return "Error allocating memory"
-            Case 23
+            Case MICR_ST_REQUEST_TIMEDOUT
                 Return "Request timed out."
-            Case 24
+            Case MICR_ST_QUERY_DATA_LENGTH_ERROR
                 Return "Error getting the length of the data returned from the device."
-            Case 25
+            Case MICR_ST_DEVICE_CONNECTION_ERROR
                 Return "Error connecting to the device."
-            Case 26
+            Case MICR_ST_DEVICE_NOT_OPEN
                 Return "Error device is not open."
-            Case 27
+            Case MICR_ST_ERR_GET_DOM_POINTER
                 Return "Error getting the pointer to DOM."
-            Case 28
+            Case MICR_ST_ERR_LOAD_XML
                 Return "Error loading XML."
-            Case 29
+            Case MICR_ST_KEY_NUMBER_NOT_FOUND
                 Return "Error finding key number."
-            Case 30
+            Case MICR_ST_ERR_INTERNET_CONNECT
                 Return "Error connecting to internet."
-            Case 31
+            Case MICR_ST_ERR_HTTP_OPEN_REQUEST
                 Return "Error HTTP Open."
-            Case 32
+            Case MICR_ST_ERR_HTTP_SEND_REQUEST
                 Return "Error HTTP Send."
-            Case 33
+            Case MICR_ST_ERR_CREATE_EVENT
                 Return "Error creating event."
-            Case 34
+            Case MICR_ST_ERR_DOM_CREATE_NODE
                 Return "Error DOM: creating node."
-            Case 35
+            Case MICR_ST_ERR_DOM_QUERY_INTERFACE
                 Return "Error DOM: query interface."
-            Case 36
+            Case MICR_ST_ERR_DOM_ADD_KEY
                 Return "Error DOM: add key."
-            Case 37
+            Case MICR_ST_ERR_DOM_APPEND_CHILD
                 Return "Error DOM: append child."
-            Case 38
+            Case MICR_ST_ERR_DOM_GET_DOCUMENT_ELEMENT
                 Return "Error DOM: get document element."
-            Case 39
+            Case MICR_ST_ERR_DOM_GET_XML
                 Return "Error DOM: get xml."
-            Case 40
+            Case MICR_ST_ERR_DOM_GET_ITEM
                 Return "Error DOM: get item."
-            Case 41
+            Case MICR_ST_ERR_DOM_GET_CHILD_NODES
                 Return "Error DOM: get child node."
-            Case 42
+            Case MICR_ST_ERR_DOM_GET_BASE_NAME
                 Return "Error DOM: get base name."
-            Case 43
+            Case MICR_ST_ERR_DOM_GET_LENGTH
                 Return "Error DOM: get length."
-            Case 44
+            Case MICR_ST_ERR_DOM_GET_ELEMENT_BY_TAG_NAME
                 Return "Error DOM: get element by tag name."
-            Case 45
+            Case MICR_ST_ERR_DOM_GET_TEXT
                 Return "Error DOM: get text."
-            Case 46
+            Case MICR_ST_ERR_DOM_PUT_TEXT
                 Return "Error DOM: put text."
-            Case 47
+            Case MICR_ST_ERR_HTTP_QUERY_INFO
                 Return "Error HTP Query Info."
-            Case 48
+            Case MICR_ST_INSUFFICIENT_DATA
                 Return "Error insufficient data."
-            Case 49
+            Case MICR_ST_BAD_HTTP_CONNECTION
                 Return "Error Bad HTTP Connection"
-            Case 50
+            Case MICR_ST_CONTENT_ZERO_LENGTH
                 Return "Error Get Zero Content Length"
-            Case 51
+            Case MICR_ST_BAD_DEVICE_NAME
                 Return "Error Bad Device Name"
-            Case 52
+            Case MICR_ST_BAD_DATA
                 Return "Error Bad Doc Info Buffer"
-            Case 53
+            Case MICR_ST_BAD_SECTION_NAME
                 Return "Error Bad Section Name"
-            Case 54
+            Case MICR_ST_BAD_KEY_NAME
                 Return "Error Bad Key Name"
-            Case 55
+            Case MICR_ST_BAD_VALUE_BUFFER
                 Return "Error Bad Value Buffer"
-            Case 56
+            Case MICR_ST_BAD_BUFFER_LENGTH
                 Return "Error Bad Buffer Length"
-            Case 57
+            Case MICR_ST_BAD_QUERY_PARM
                 Return "Error Bad Query Parameter"
-            Case 58
+            Case MICR_ST_BAD_IMAGE_NAME
                 Return "Error Bad Image Name"
-            Case 59
+            Case MICR_ST_BAD_BUFFER
                 Return "Error Bad Buffer"
-            Case 60
+            Case MICR_ST_BAD_BUFFER_SIZE
                 Return "Error Bad Buffer Size"
-            Case 61
+            Case MICR_ST_CONNECT_REQUEST_TIMEDOUT
                 Return "Error Bad Connect Request Timeout."
-            Case 62
+            Case MICR_ST_INSUFFICIENT_DISKSPACE
                 Return "Error Insufficient Disk space."
-            Case 63
+            Case MICR_ST_MSXML_NOT_FOUND
                 Return "Error MSXML Not Found."
-            Case 64
+            Case MICR_ST_QUERY_CONTENT_ERROR
                 Return "Error Query Content failed."
-            Case 65
+            Case MICR_ST_ERR_INTERNET_CONNECTION
                 Return "Error Internet Connection failed."
-            Case 66
+            Case MICR_ST_BAD_DEVICE_IP_OR_DOMAIN_NAME
                 Return "Error Bad IP or Domain name."
-            Case 67
+            Case MICR_ST_USB_GET_DATA_FAILED
                 Return "Error USB Get Data Failed."
-            Case 68
+            Case MICR_ST_WININET_GET_DATA_FAILED
                 Return "Error WinInet Get Data Failed."
-            Case 69
+            Case MICR_ST_HTTP_HEADER_NOT_FOUND
                 Return "Error HTTP Header Not Found."
             Case Else
                 Return "Unknown Error."
@@ -465,26 +464,26 @@ Public Class CheckReader
     Function GetAvailableDevices() As String()
         Try
             Dim AvailableDevices() As String
-            Dim intDeviceNo As Integer = 0
-            Dim intName As Integer = 0
+            Dim intReturn As Integer = 0
+            Dim intDeviceIndex As Integer = 0
             ' ReDim to -1 gives a zero-length array, so no devices returns an empty array rather
             ' than Nothing.
             ReDim AvailableDevices(-1)
-            intName = 0
+            intDeviceIndex = 0
             Dim strName As String
-            intDeviceNo = 0
+            intReturn = 0
             ' Devices are asked for by 1-based index until the first non-zero code. That code
             ' stays in LastErrorCode, so after a normal listing LastErrorCode is the code that
             ' ended the list.
-            Do While intDeviceNo = 0
-                intName = intName + 1
+            Do While intReturn = MICR_ST_OK
+                intDeviceIndex = intDeviceIndex + 1
                 ' A fresh 200-space buffer each time. Trim removes the padding left after the
                 ' name.
                 strName = Space(200)
-                intDeviceNo = MTMICRGetDevice(intName, strName)
-                SetLastError(intDeviceNo)
+                intReturn = MTMICRGetDevice(intDeviceIndex, strName)
+                SetLastError(intReturn)
                 strName = strName.Trim
-                If (intDeviceNo = 0) Then
+                If (intReturn = MICR_ST_OK) Then
                     ' Names of zero or one character are skipped.
                     If Len(strName) > 1 Then
                         ReDim Preserve AvailableDevices(AvailableDevices.GetUpperBound(0) + 1)
@@ -523,7 +522,7 @@ Public Class CheckReader
                 intResult = MICR_ST_UNKNOWN_ERROR
             End Try
 
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 'Get Paper Settings
                 If strBuffer.Contains("<ManualFeeder>EMPTY</ManualFeeder>") = True Then
                     Return False
@@ -551,7 +550,7 @@ Public Class CheckReader
             ReturnValue = MTMICROpenDevice(DeviceName)
             SetLastError(ReturnValue)
             MTMICRCloseDevice(DeviceName)
-            If ReturnValue = 0 Then
+            If ReturnValue = MICR_ST_OK Then
                 Return True
             Else
                 Return False
@@ -571,7 +570,7 @@ Public Class CheckReader
             strResult = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceStatus", strResult, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 ' The unused tail of the buffer is still Chr(0), and that character is not legal
                 ' in XML. It must be removed before ReadXml, or the parse throws.
                 strResult = strResult.Replace(Chr(0), "")
@@ -608,7 +607,7 @@ Public Class CheckReader
             strResult = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceStatus", strResult, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strResult = strResult.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -640,7 +639,7 @@ Public Class CheckReader
             Dim intResult As Integer = 0
             intResult = MTMICROpenDevice(strDeviceName)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 Return True
             Else
                 MTMICRCloseDevice(DeviceName)
@@ -676,7 +675,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceStatus", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -703,7 +702,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceStatus", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -734,7 +733,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceUsage", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -760,7 +759,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceUsage", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -789,7 +788,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceCapabilities", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -815,7 +814,7 @@ Public Class CheckReader
             strBuffer = StrDup(intBuffer, Chr(0))
             intResult = MTMICRQueryInfo(strDeviceName, "DeviceCapabilities", strBuffer, intBuffer)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 strBuffer = strBuffer.Replace(Chr(0), "")
                 Dim reader As System.IO.StringReader
                 Dim ds As DataSet = New DataSet
@@ -846,7 +845,6 @@ Public Class CheckReader
             Dim intReturn As Integer
             Dim strResult As String
             Dim intResultSize As Integer
-            Dim strErrorString As String
             ' The options document is built up inside this 8096-character buffer. intOptions
             ' travels ByRef with every call.
             strOptions = StrDup(8096, Chr(0))
@@ -855,7 +853,7 @@ Public Class CheckReader
             strResult = ""
             ' No local intResult is declared here, so this sets the field behind Result. Each
             ' document starts as Failed (1) until one of the success branches below sets 0.
-            intResult = 1
+            intResult = Results.Failed
             'Get Check Ready
             If IsScannerReady() = False Then
                 CloseScanner()
@@ -981,7 +979,7 @@ Public Class CheckReader
             SetLastError(intReturn)
             intResultSize = 1024
             strResult = StrDup(intResultSize, Chr(0))
-            If intReturn = 0 Then
+            If intReturn = MICR_ST_OK Then
                 'Get Return Code
                 intReturn = MTMICRGetValue(strDocInfo, "CommandStatus", "ReturnCode", strResult, intResultSize)
                 'Get Firmware Version
@@ -1043,22 +1041,22 @@ Public Class CheckReader
                 ' not set success.
                 If Me.ReadType = ReadTypes.Check Then
                     If Trim(udtTemp.RawMICRData) = "" Then
-                        intResult = 1
+                        intResult = Results.Failed
                     Else
-                        intResult = 0
+                        intResult = Results.Success
                     End If
                     udtTemp.ImageS1 = ConvertImageToBiTonal(udtTemp.ImageS1)
                     udtTemp.ImageS2 = ConvertImageToBiTonal(udtTemp.ImageS2)
                     MICRData = udtTemp
                 ElseIf Me.ReadType = ReadTypes.ID Then
                     If Not IsNothing(udtTemp.ImageS1) Then
-                        intResult = 0
+                        intResult = Results.Success
                         MICRData = udtTemp
                     End If
                 ElseIf Me.ReadType = ReadTypes.MSR Then
                     ' MSR reports success whenever MTMICRProcessCheck returned 0, even if every
                     ' track is empty.
-                    intResult = 0
+                    intResult = Results.Success
                     MICRData = udtTemp
                 End If
                 ' Callers read Result and MICRData from the returned instance.
@@ -1079,16 +1077,16 @@ Public Class CheckReader
     ''' <summary>
     ''' Side is the same 1-based index used for ImageOptions: 1 is FRONT and 2 is BACK for checks.
     ''' </summary>
-    Private Function GetImage(Side As Integer, mtDocInfo As String) As Image
+    Private Function GetImage(Side As Integer, strDocInfo As String) As Image
         Try
             Dim intResult As Integer = 0
             Dim strResult As String = ""
             Dim intResultSize As Integer = 1024
             intResult = 0
             strResult = StrDup(intResultSize, Chr(0))
-            intResult = MTMICRGetIndexValue(mtDocInfo, "ImageInfo", "ImageSize", Side, strResult, intResultSize)
+            intResult = MTMICRGetIndexValue(strDocInfo, "ImageInfo", "ImageSize", Side, strResult, intResultSize)
             SetLastError(intResult)
-            If intResult = 0 Then
+            If intResult = MICR_ST_OK Then
                 Dim intImageSize As Integer
                 ' CBool on a numeric string: "0" means no image and returns Nothing. A non-numeric
                 ' size throws InvalidCastException, which is rethrown.
@@ -1099,28 +1097,28 @@ Public Class CheckReader
                     intResultSize = 1024
                     ' The image id goes into the same strResult buffer and is then handed to
                     ' MTMICRGetImage.
-                    intResult = MTMICRGetIndexValue(mtDocInfo, "ImageInfo", "ImageURL", Side, strResult, intResultSize)
+                    intResult = MTMICRGetIndexValue(strDocInfo, "ImageInfo", "ImageURL", Side, strResult, intResultSize)
                     intResult = MTMICRGetImage(DeviceName, strResult, strImageBuffer, intImageSize)
-                    If intResult = 0 Then
+                    If intResult = MICR_ST_OK Then
                         Dim fileno As Integer
                         fileno = FreeFile()
                         ' GetTempFileName creates an empty file and already returns a full path.
                         ' Combine returns a rooted second argument as it is, so the path does not
                         ' change.
-                        Dim fileNoString As String = System.IO.Path.GetTempFileName
-                        fileNoString = System.IO.Path.Combine(System.IO.Path.GetTempPath(), fileNoString)
-                        FileOpen(fileno, fileNoString, OpenMode.Binary, OpenAccess.Write)
+                        Dim strTempFile As String = System.IO.Path.GetTempFileName
+                        strTempFile = System.IO.Path.Combine(System.IO.Path.GetTempPath(), strTempFile)
+                        FileOpen(fileno, strTempFile, OpenMode.Binary, OpenAccess.Write)
                         ' Binary mode writes the string's characters as bytes with no length
                         ' header, so the file holds only the image data.
                         FilePut(fileno, strImageBuffer)
                         FileClose(fileno)
                         ' The decoder picks TIF or JPG from the file contents, so every
                         ' ColorOptions setting goes through the same path.
-                        Dim tmpimg As Image = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(fileNoString)))
+                        Dim tmpimg As Image = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(strTempFile)))
                         ' A failed delete is ignored so the decoded image is still returned.
-                        If IO.File.Exists(fileNoString) Then
+                        If IO.File.Exists(strTempFile) Then
                             Try
-                                IO.File.Delete(fileNoString)
+                                IO.File.Delete(strTempFile)
                             Catch ex As Exception
                             End Try
                         End If
@@ -1157,9 +1155,9 @@ Public Class CheckReader
     Public Function GetRegistryValue(RootKey As Microsoft.Win32.RegistryKey, SubKey As String, KeyName As String)
         Try
             Dim regSubKey As Microsoft.Win32.RegistryKey = RootKey.OpenSubKey(SubKey, False)
-            Dim x As Object = regSubKey.GetValue(KeyName)
+            Dim regValue As Object = regSubKey.GetValue(KeyName)
             regSubKey.Close()
-            Return x
+            Return regValue
         Catch ex As Exception
             Return ""
         End Try
