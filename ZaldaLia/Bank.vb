@@ -27,19 +27,19 @@ Imports PeldaLin
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString, "SELECT * FROM Banks WHERE BankID = @BankID", "DefaultDataSetName", 0, 0, "Default", "@BankID", BankID)
             If ds.Tables(0).Rows.Count = 0 Then Return Nothing
             Dim row As DataRow = ds.Tables(0).Rows(0)
-            Dim load As New Bank(data)
-            load.BankID = row("BankID").ToString
-            load.BankName = row("BankName").ToString
-            load.Address1 = row("Address1").ToString
-            load.Address2 = row("Address2").ToString
-            load.City = row("City").ToString
-            load.State = row("State").ToString
-            load.ZipCode = row("Zip").ToString
-            load.Phone = row("Phone").ToString
-            load.Fax = row("Fax").ToString
-            load.RoutingNo = row("RoutingNo").ToString
-            load.NSFCharge = CDbl(row("NSFCharge"))
-            Return load
+            Dim objBank As New Bank(data)
+            objBank.BankID = row("BankID").ToString
+            objBank.BankName = row("BankName").ToString
+            objBank.Address1 = row("Address1").ToString
+            objBank.Address2 = row("Address2").ToString
+            objBank.City = row("City").ToString
+            objBank.State = row("State").ToString
+            objBank.ZipCode = row("Zip").ToString
+            objBank.Phone = row("Phone").ToString
+            objBank.Fax = row("Fax").ToString
+            objBank.RoutingNo = row("RoutingNo").ToString
+            objBank.NSFCharge = CDbl(row("NSFCharge"))
+            Return objBank
         Catch ex As Exception
             Throw ex
         End Try

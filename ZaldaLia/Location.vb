@@ -99,9 +99,8 @@ Public Class Location
             Return bUseCheckGuard
         End Get
         Set(ByVal value As Boolean)
-            ' CInt(True) is -1 and CBool(-1) is True, so the stored value always equals the input.
             ' A non-zero column value assigned here arrives as True.
-            bUseCheckGuard = CBool(CInt(value))
+            bUseCheckGuard = value
         End Set
     End Property
 
@@ -420,13 +419,13 @@ Public Class Location
 
     Public Function LocationExists(ByVal LocationID As String) As Boolean
         Dim ds As DataSet
-        Dim str As String
+        Dim strSQL As String
         Try
             ds = New DataSet
 
             ' Returns True when at least one row has this LocationID.
-            str = "SELECT * FROM Location WHERE LocationID = '" & rq(LocationID) & "'"
-            ds = data.ExecuteDataset(data.GetConnectionString, str)
+            strSQL = "SELECT * FROM Location WHERE LocationID = '" & rq(LocationID) & "'"
+            ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
             If ds.Tables(0).Rows.Count > 0 Then
                 Return True
             Else

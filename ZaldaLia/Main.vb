@@ -110,7 +110,7 @@ Module Main
 
     Public Function BuildSQLStatement(ByVal DatabaseVersion As eDataBaseType, ByVal FieldName As String, ByVal oProperty As String, ByVal DataType As DataType, ByVal ExactMatch As Boolean) As String
         Try
-            Dim WhereSQL As String, likeOperator As String, equalsOperator As String, searchText As String, val As String
+            Dim WhereSQL As String, likeOperator As String, equalsOperator As String, searchText As String
 
             If oProperty = "" Then Return Nothing
 
@@ -178,8 +178,7 @@ Module Main
                     If CType(oProperty, Double) <> 0 Then WhereSQL = FieldName & " " & equalsOperator & " " & oProperty & " AND "
                 Case DataType.oString
                     If oProperty <> "" Then
-                        val = """"""
-                        If oProperty = val Then oProperty = ""
+                        If oProperty = """""" Then oProperty = ""
                         If ExactMatch Then
                             WhereSQL = FieldName & " " & equalsOperator & " '" & oProperty & "' AND "
                         Else
@@ -206,10 +205,7 @@ Module Main
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function rq(ByVal strString As String) As String
-        Dim sDest As String = Replace(strString, "'", "''")
-
-        'Return formatted string
-        Return sDest
+        Return Replace(strString, "'", "''")
     End Function
 
 #End Region
@@ -272,14 +268,14 @@ Module Main
                 sw = File.AppendText(filePath)
                 ' Write a String to the file.
                 If StringToWrite.Contains(vbCrLf) Then
-                    sw.WriteLine((CLng(NewDate - debugDate)).ToString.PadRight(15) & vbTab & vbTab & "[" & StringToWrite.Replace(vbCrLf, "") & "]" & vbCrLf)
+                    sw.WriteLine((NewDate - debugDate).ToString.PadRight(15) & vbTab & vbTab & "[" & StringToWrite.Replace(vbCrLf, "") & "]" & vbCrLf)
                 Else
-                    sw.WriteLine((CLng(NewDate - debugDate)).ToString.PadRight(15) & vbTab & vbTab & "[" & StringToWrite & "]")
+                    sw.WriteLine((NewDate - debugDate).ToString.PadRight(15) & vbTab & vbTab & "[" & StringToWrite & "]")
                 End If
                 ' Close the stream.
                 sw.Close()
 
-                Return CLng(Now.Ticks)
+                Return Now.Ticks
             Else
                 Return 0
             End If

@@ -291,11 +291,11 @@ Imports MelvaLor.ErrorHandler
 
             strSql += ",GetFingerprintForEachCheck = " & Convert.ToInt16(GetFingerprintForEachCheck)
             strSql += ",SuperimposeFingerPrintOnCheck = " & Convert.ToInt16(SuperimposeFingerPrintOnCheck)
-            strSql += ",MinimumFingerprintAmountToPrintOnCheck = " & Convert.ToDouble(MinimumFingerprintAmountToPrintOnCheck).ToString(CultureInfo.InvariantCulture)
+            strSql += ",MinimumFingerprintAmountToPrintOnCheck = " & MinimumFingerprintAmountToPrintOnCheck.ToString(CultureInfo.InvariantCulture)
 
             strSql += ",BackupReminderDays = " & Convert.ToInt16(BackupReminderDays)
 
-            strSql += ",VerificationMultiplier = " & Convert.ToDouble(VerificationMultiplier).ToString(CultureInfo.InvariantCulture)
+            strSql += ",VerificationMultiplier = " & VerificationMultiplier.ToString(CultureInfo.InvariantCulture)
 
             strSql += ",ServiceTimeout = " & Convert.ToDouble(ServiceTimeout).ToString(CultureInfo.InvariantCulture)
 
