@@ -35,7 +35,7 @@ Public Class Company
     ''' <summary>
     ''' Starts as ActiveOnly, so Find on a fresh object skips inactive companies.
     ''' </summary>
-    Private intActiveType As Integer = 1
+    Private intActiveType As Integer = ActiveTypes.ActiveOnly
     Private bDummyMode As Integer
 
 
@@ -419,17 +419,17 @@ Public Class Company
         Set(ByVal value As Image)
             Try
                 If Not IsNothing(value) Then
-                    Dim M As New System.IO.MemoryStream
+                    Dim ms As New System.IO.MemoryStream
                     ' Every image is re-encoded as JPEG whatever its source format. These bytes
                     ' are what AddNew and Update store. JPEG is lossy, so reading an image and
                     ' assigning it back stores a re-compressed copy.
-                    value.Save(M, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    binPicArray = M.ToArray
+                    value.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    binPicArray = ms.ToArray
                     binPicture = value
                     ' ToArray has already copied the bytes, so closing the stream does not affect
                     ' binPicArray.
-                    M.Flush()
-                    M.Close()
+                    ms.Flush()
+                    ms.Close()
                 Else
                     ' Nothing clears the bytes, and the next AddNew or Update writes '' to the
                     ' Picture column.
@@ -456,12 +456,12 @@ Public Class Company
         Set(ByVal value As Image)
             If Not IsNothing(value) Then
                 Try
-                    Dim M As New System.IO.MemoryStream
-                    value.Save(M, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    binImgArray1 = M.ToArray
+                    Dim ms As New System.IO.MemoryStream
+                    value.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    binImgArray1 = ms.ToArray
                     binImage1 = value
-                    M.Flush()
-                    M.Close()
+                    ms.Flush()
+                    ms.Close()
                 Catch ex As Exception
                     Throw ex
                 End Try
@@ -486,12 +486,12 @@ Public Class Company
         Set(ByVal value As Image)
             If Not IsNothing(value) Then
                 Try
-                    Dim M As New System.IO.MemoryStream
-                    value.Save(M, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    binImgArray2 = M.ToArray
+                    Dim ms As New System.IO.MemoryStream
+                    value.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    binImgArray2 = ms.ToArray
                     binImage2 = value
-                    M.Flush()
-                    M.Close()
+                    ms.Flush()
+                    ms.Close()
                 Catch ex As Exception
                     Throw ex
                 End Try
@@ -530,12 +530,10 @@ Public Class Company
             Dim bInsert As Boolean
             Dim strInsert As String
             Dim strGUID As String
-            Dim tmpGUID As System.Guid
             If Not OverrideUID Then
                 ' NewGuid().ToString gives the 36-character hyphenated form, 8-4-4-4-12 hex
                 ' digits, which is stored as CompanyID.
-                tmpGUID = System.Guid.NewGuid
-                strGUID = tmpGUID.ToString
+                strGUID = System.Guid.NewGuid.ToString
             Else
                 ' strUID is filled only by an earlier AddNew or by a load from the database,
                 ' because UID has no setter. The object must already carry a UID for this insert
@@ -592,12 +590,12 @@ Public Class Company
                 ' plain quoted text.
                 strInsert = strInsert & ",'" & ConvertToDateTime(Me.data.LoginInfo.DatabaseType, dtDOB) & "'"
                 ' Sex is written unquoted as its enum number: 0, 1 or 2.
-                strInsert = strInsert & "," & CType(intSex, String) & ""
+                strInsert = strInsert & "," & intSex & ""
                 strInsert = strInsert & ",'" & rq(Me.PicturePath) & "'"
                 strInsert = strInsert & ",'" & rq(Me.AdditionalImage1Path) & "'"
                 strInsert = strInsert & ",'" & rq(Me.AdditionalImage2Path) & "'"
                 strInsert = strInsert & ",'" & rq(strFeeTable) & "'"
-                strInsert = strInsert & "," & CType(bDummyMode, String) & ""
+                strInsert = strInsert & "," & bDummyMode & ""
                 ' Convert.ToInt32 turns True into 1 and False into 0. These are the same values
                 ' Find filters on for ActiveOnly and InactiveOnly.
                 strInsert = strInsert & "," & System.Convert.ToInt32(Me.bActive) & ""
@@ -622,12 +620,12 @@ Public Class Company
                 strInsert = strInsert & ",'" & rq(strIssuedBy) & "'"
                 strInsert = strInsert & ",'" & rq(Me.DLExpireDate) & "'"
                 strInsert = strInsert & ",NULL"
-                strInsert = strInsert & "," & CType(intSex, String) & ""
+                strInsert = strInsert & "," & intSex & ""
                 strInsert = strInsert & ",'" & rq(Me.PicturePath) & "'"
                 strInsert = strInsert & ",'" & rq(Me.AdditionalImage1Path) & "'"
                 strInsert = strInsert & ",'" & rq(Me.AdditionalImage2Path) & "'"
                 strInsert = strInsert & ",'" & rq(strFeeTable) & "'"
-                strInsert = strInsert & "," & CType(bDummyMode, String) & ""
+                strInsert = strInsert & "," & bDummyMode & ""
                 strInsert = strInsert & "," & System.Convert.ToInt32(Me.bActive) & ""
                 strInsert = strInsert & "," & CType(CompanyType, Integer) & ""
                 strInsert = strInsert & ",'" & rq(DefaultConductor) & "'"
@@ -922,10 +920,9 @@ Public Class Company
             Dim ds As System.Data.DataSet
             Dim arrResults(-1) As Company
             Dim intCounter As Integer
-            Dim strSQL, strWhere, strFieldList As String
+            Dim strSQL, strWhere As String
             If OrderBy <> "" Then OrderBy = OrderByColumns(OrderBy)
             strWhere = ""
-            strFieldList = "CompanyID,CompanyName,Address1,Address2,City,State,Zip,Phone,Fax,Active,AcctNo,FeeTable,DummyMode,LastUsed,IDNo,IDType,DOB,SSN,Sex,IssuedBy,DLExpireDate,PicturePath,AddImage1Path,AddImage2Path,LastUsed,DefaultConductor"
             strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "CompanyName", Me.strCompanyName, Main.DataType.oString)
             strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Address1", strAddress1, Main.DataType.oString)
             strWhere = strWhere & Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "Address2", strAddress2, Main.DataType.oString)
@@ -1388,11 +1385,11 @@ Public Class Company
         Try
             ' The stream is not closed, because Image.FromStream requires its stream to stay open
             ' for the lifetime of the returned Image.
-            Dim M As New System.IO.MemoryStream
+            Dim ms As New System.IO.MemoryStream
             ' A Nothing array throws here, and an empty or unreadable one makes FromStream throw.
             ' Both land in the Catch, so the image getters return Nothing instead of raising.
-            M.Write(PictureData, 0, PictureData.Length)
-            Return Image.FromStream(M)
+            ms.Write(PictureData, 0, PictureData.Length)
+            Return Image.FromStream(ms)
         Catch
             Return Nothing
         End Try

@@ -22,7 +22,7 @@ Imports PeldaLin
         Female = 2
     End Enum
     ''' <summary>
-    ''' New customers start as Individual, because intCustomerType is initialised to 1.
+    ''' New customers start as Individual, because intCustomerType is initialised to Individual.
     ''' </summary>
     Public Enum CustomerTypes
         Individual = 1
@@ -69,7 +69,7 @@ Imports PeldaLin
     Dim dtDLExp As String
     Dim intSex As Integer
     Dim bActive As Boolean
-    Dim intCustomerType As Integer = 1
+    Dim intCustomerType As Integer = CustomerTypes.Individual
     ''' <summary>
     ''' Despite its prefix, this is an Integer. It is written as a bare number at insert and
     ''' never written by Update.
@@ -368,8 +368,7 @@ Imports PeldaLin
     Public Property Picture() As Image
         Get
             Try
-                Dim pic = GetPicture(binPicArray)
-                Return pic
+                Return GetPicture(binPicArray)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -404,8 +403,7 @@ Imports PeldaLin
     Public Property AdditionalImage1() As Image
         Get
             Try
-                Dim pic = GetPicture(binImgArray1)
-                Return pic
+                Return GetPicture(binImgArray1)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -436,8 +434,7 @@ Imports PeldaLin
     Public Property AdditionalImage2() As Image
         Get
             Try
-                Dim pic = GetPicture(binImgArray2)
-                Return pic
+                Return GetPicture(binImgArray2)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -508,12 +505,11 @@ Imports PeldaLin
     ''' </summary>
     Public Sub AddNew(ByVal OverrideUID As Boolean)
         Try
-            Dim lret As Boolean
+            Dim bResult As Boolean
             Dim strsql As String
             Dim strNewUID As String
             If Not OverrideUID Then
-                Dim gidid As Guid = Guid.NewGuid
-                strNewUID = gidid.ToString
+                strNewUID = Guid.NewGuid.ToString
             Else
                 strNewUID = strUID
             End If
@@ -651,8 +647,8 @@ Imports PeldaLin
             End If
             ' Failures come back as a False return instead of an exception. The stored error
             ' is rethrown here so callers see a failed insert as an exception.
-            lret = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
-            If Not lret Then
+            bResult = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -676,7 +672,7 @@ Imports PeldaLin
     ''' </summary>
     Public Sub Update()
         Try
-            Dim lret As Boolean
+            Dim bResult As Boolean
             Dim strsql As String
             strsql = ""
             ' Same NULL rule for DOB as in AddNew. An empty or never-set DOB clears the stored
@@ -760,8 +756,8 @@ Imports PeldaLin
                 strsql &= ",HomeLength = '" & rq(HomeLength) & "'"
                 strsql &= " WHERE CustomerID = '" & rq(strUID) & "'"
             End If
-            lret = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
-            If Not lret Then
+            bResult = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -946,15 +942,15 @@ Imports PeldaLin
             If strsql.IndexOf("AND") <> -1 Then
                 strsql = strsql.Substring(0, strsql.LastIndexOf("AND") - 1)
             End If
-            ' OD stays " ASC" whenever OrderBy is empty, so the CustomerLast default always
-            ' sorts ascending.
-            Dim OD As String = " ASC"
+            ' strDirection stays " ASC" whenever OrderBy is empty, so the CustomerLast default
+            ' always sorts ascending.
+            Dim strDirection As String = " ASC"
             If OrderBy <> "" Then
                 Select Case Direction
                     Case Direction.Ascending
-                        OD = " ASC"
+                        strDirection = " ASC"
                     Case Direction.Descending
-                        OD = " DESC"
+                        strDirection = " DESC"
                 End Select
             Else
                 OrderBy = "CustomerLast"
@@ -966,9 +962,9 @@ Imports PeldaLin
             Dim PreviousRecords As Integer = ((PageNumber - 1) * RecordsPerPage)
             Dim NextRecords As Integer = ((PageNumber * RecordsPerPage) + 1)
             If strsql <> "" Then
-                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & strDirection & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             Else
-                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & strDirection & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             End If
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString(), strsql)
             ReDim ColCustomers(ds.Tables(0).Rows.Count - 1)
@@ -1134,13 +1130,13 @@ Imports PeldaLin
             If strsql.IndexOf("AND") <> -1 Then
                 strsql = strsql.Substring(0, strsql.LastIndexOf("AND") - 1)
             End If
-            Dim OD As String = " ASC"
+            Dim strDirection As String = " ASC"
             If OrderBy <> "" Then
                 Select Case Direction
                     Case Direction.Ascending
-                        OD = " ASC"
+                        strDirection = " ASC"
                     Case Direction.Descending
-                        OD = " DESC"
+                        strDirection = " DESC"
                 End Select
             Else
                 OrderBy = "CustomerLast"
@@ -1149,9 +1145,9 @@ Imports PeldaLin
             Dim PreviousRecords As Integer = ((PageNumber - 1) * RecordsPerPage)
             Dim NextRecords As Integer = ((PageNumber * RecordsPerPage) + 1)
             If strsql <> "" Then
-                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & strDirection & ") AS Row, Customers.* FROM Customers WHERE " & strsql & ") AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             Else
-                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & OD & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
+                strsql = "SELECT " & strFields & " FROM (SELECT ROW_NUMBER() OVER (ORDER BY " & OrderBy & strDirection & ") AS Row, Customers.* FROM Customers) AS ResultsWithRowNumbers WHERE(Row > " & PreviousRecords & " AND Row < " & NextRecords & ")"
             End If
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString(), strsql)
             ReDim ColCustomers(ds.Tables(0).Rows.Count - 1)
@@ -1353,7 +1349,7 @@ Imports PeldaLin
     ''' </summary>
     Public Sub Delete(ByVal Customer As Customer, ByVal MakePermanent As Boolean)
         Try
-            Dim lret As Boolean
+            Dim bResult As Boolean
             Dim strsql As String
             strsql = ""
             If MakePermanent Then
@@ -1361,8 +1357,8 @@ Imports PeldaLin
             Else
                 strsql = "UPDATE Customers SET Active = 0 WHERE CustomerID = '" & rq(Customer.UID) & "'"
             End If
-            lret = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
-            If Not lret Then
+            bResult = data.ExecuteNonQuery(data.GetConnectionString(), strsql)
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -1377,12 +1373,12 @@ Imports PeldaLin
     ''' </summary>
     Public Sub UnDelete(ByVal Customer As Customer)
         Try
-            Dim lRet As Boolean
+            Dim bResult As Boolean
             Dim strSQL As String = ""
 
             strSQL = "UPDATE Customers SET Active = 1 WHERE CustomerID = '" & rq(Customer.UID) & "'"
-            lRet = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
-            If Not lRet Then
+            bResult = data.ExecuteNonQuery(data.GetConnectionString(), strSQL)
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -1429,12 +1425,12 @@ Imports PeldaLin
     ''' </summary>
     Private Sub AddPicture()
         Try
-            Dim lRet As Boolean
+            Dim bResult As Boolean
 
             If Not IsNothing(binPicArray) Then
                 If binPicArray.Length > 0 Then
-                    lRet = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET Picture = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binPicArray)
-                    If Not lRet Then
+                    bResult = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET Picture = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binPicArray)
+                    If Not bResult Then
                         Throw data.LastDataError.GetException()
                         Exit Sub
                     End If
@@ -1451,8 +1447,8 @@ Imports PeldaLin
     ''' </summary>
     Public Sub DeleteCustomerPicture()
         Try
-            Dim lret As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET Picture = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
-            If Not lret Then
+            Dim bResult As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET Picture = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -1466,12 +1462,12 @@ Imports PeldaLin
     ''' </summary>
     Private Sub AddImage()
         Try
-            Dim lRet As Boolean
+            Dim bResult As Boolean
 
             If Not IsNothing(binImgArray1) Then
                 If binImgArray1.Length > 0 Then
-                    lRet = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET AddImage1 = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binImgArray1)
-                    If Not lRet Then
+                    bResult = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET AddImage1 = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binImgArray1)
+                    If Not bResult Then
                         Throw data.LastDataError.GetException()
                         Exit Sub
                     End If
@@ -1488,8 +1484,8 @@ Imports PeldaLin
     ''' </summary>
     Public Sub DeleteCustomerID()
         Try
-            Dim lret As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET AddImage1 = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
-            If Not lret Then
+            Dim bResult As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET AddImage1 = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -1503,12 +1499,12 @@ Imports PeldaLin
     ''' </summary>
     Private Sub AddImage2()
         Try
-            Dim lRet As Boolean
+            Dim bResult As Boolean
 
             If Not IsNothing(binImgArray2) Then
                 If binImgArray2.Length > 0 Then
-                    lRet = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET AddImage2 = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binImgArray2)
-                    If Not lRet Then
+                    bResult = data.ExecuteBinaryInsert(data.GetConnectionString(), "UPDATE Customers SET AddImage2 = @PICTURE WHERE CustomerID = '" & rq(Me.UID) & "'", "@PICTURE", binImgArray2)
+                    If Not bResult Then
                         Throw data.LastDataError.GetException()
                         Exit Sub
                     End If
@@ -1525,8 +1521,8 @@ Imports PeldaLin
     ''' </summary>
     Public Sub DeleteFingerprintImage()
         Try
-            Dim lret As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET AddImage2 = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
-            If Not lret Then
+            Dim bResult As Boolean = data.ExecuteNonQuery(data.GetConnectionString(), "UPDATE Customers SET AddImage2 = '' WHERE CustomerID = '" & rq(Me.UID) & "'")
+            If Not bResult Then
                 Throw data.LastDataError.GetException()
                 Exit Sub
             End If
@@ -1566,8 +1562,7 @@ Imports PeldaLin
             ' saving of the returned image fail.
             Dim strm As New System.IO.MemoryStream()
             strm.Write(PictureData, 0, PictureData.Length)
-            Dim bmp As Image = System.Drawing.Image.FromStream(strm)
-            Return bmp
+            Return System.Drawing.Image.FromStream(strm)
         Catch ex As Exception
             ' Any failure to decode gives Nothing instead of an exception. A Nothing array
             ' fails at PictureData.Length, and an empty array fails in FromStream. So a

@@ -141,8 +141,8 @@ Imports System.Security.Cryptography
             ' A TopN of 0 means no practical limit, so it becomes a very large TOP value rather
             ' than TOP 0.
             If TopN = 0 Then TopN = 1000000000
-            Dim d As DataSet
-            Dim db(-1) As CustomerBanks
+            Dim ds As DataSet
+            Dim arrResults(-1) As CustomerBanks
             Dim i As Integer
             Dim strBase As String = ""
             Dim strOrderBy As String = ""
@@ -209,38 +209,38 @@ Imports System.Security.Cryptography
                         strBase &= " ORDER BY " & strOrderBy & " DESC"
                 End Select
             End If
-            d = data.ExecuteDataset(data.GetConnectionString, strBase)
+            ds = data.ExecuteDataset(data.GetConnectionString, strBase)
 
             ' With no rows this becomes a zero-length array, so callers get an empty array rather
             ' than Nothing.
-            ReDim db(d.Tables(0).Rows.Count - 1)
-            For i = 0 To d.Tables(0).Rows.Count - 1
-                db(i) = New CustomerBanks(data)
-                db(i).strUID = d.Tables(0).Rows(i)("UID")
-                db(i).CustomerID = d.Tables(0).Rows(i)("CustomerID")
-                db(i).CompanyID = d.Tables(0).Rows(i)("CompanyID")
-                db(i).BankID = d.Tables(0).Rows(i)("BankID")
-                db(i).AccountNumber = d.Tables(0).Rows(i)("AcctNo")
+            ReDim arrResults(ds.Tables(0).Rows.Count - 1)
+            For i = 0 To ds.Tables(0).Rows.Count - 1
+                arrResults(i) = New CustomerBanks(data)
+                arrResults(i).strUID = ds.Tables(0).Rows(i)("UID")
+                arrResults(i).CustomerID = ds.Tables(0).Rows(i)("CustomerID")
+                arrResults(i).CompanyID = ds.Tables(0).Rows(i)("CompanyID")
+                arrResults(i).BankID = ds.Tables(0).Rows(i)("BankID")
+                arrResults(i).AccountNumber = ds.Tables(0).Rows(i)("AcctNo")
                 ' The row's Active value (1 or 0) is stored in BankType as ActiveOnly or
                 ' InactiveOnly, and in the Active property.
-                db(i).BankType = d.Tables(0).Rows(i)("Active")
-                db(i).bActive = Convert.ToBoolean(d.Tables(0).Rows(i)("Active"))
-                db(i).Memo = d.Tables(0).Rows(i)("Memo")
-                db(i).dtLastUsed = d.Tables(0).Rows(i)("LastUsed")
-                db(i).MakerID = d.Tables(0).Rows(i)("MakerID")
+                arrResults(i).BankType = ds.Tables(0).Rows(i)("Active")
+                arrResults(i).bActive = Convert.ToBoolean(ds.Tables(0).Rows(i)("Active"))
+                arrResults(i).Memo = ds.Tables(0).Rows(i)("Memo")
+                arrResults(i).dtLastUsed = ds.Tables(0).Rows(i)("LastUsed")
+                arrResults(i).MakerID = ds.Tables(0).Rows(i)("MakerID")
                 ' For a customer sort, the first name stands in when the last name is empty, so
                 ' nameless rows still get a sort label.
                 If strOrderBy = "CustomerLast" Then
-                    If d.Tables(0).Rows(i)("CustomerLast") = "" Then
-                        If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)("CustomerFirst")
+                    If ds.Tables(0).Rows(i)("CustomerLast") = "" Then
+                        If strOrderBy <> "" Then arrResults(i).OrderByFieldValue = ds.Tables(0).Rows(i)("CustomerFirst")
                     Else
-                        If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)("CustomerLast")
+                        If strOrderBy <> "" Then arrResults(i).OrderByFieldValue = ds.Tables(0).Rows(i)("CustomerLast")
                     End If
                 Else
-                    If strOrderBy <> "" Then db(i).OrderByFieldValue = d.Tables(0).Rows(i)(strOrderBy)
+                    If strOrderBy <> "" Then arrResults(i).OrderByFieldValue = ds.Tables(0).Rows(i)(strOrderBy)
                 End If
             Next
-            Return db
+            Return arrResults
         Catch ex As Exception
             Throw ex
         End Try
@@ -248,22 +248,22 @@ Imports System.Security.Cryptography
 
     Public Function GetCustomerBank(ByVal UID As String) As CustomerBanks
         Try
-            Dim d As DataSet
+            Dim ds As DataSet
             Dim cb As New CustomerBanks(data)
             Dim strBase As String = "SELECT TOP 1 * FROM CustBanks WHERE UID = '" & rq(UID) & "'"
-            d = data.ExecuteDataset(data.GetConnectionString, strBase)
+            ds = data.ExecuteDataset(data.GetConnectionString, strBase)
             ' No matching UID returns Nothing rather than an empty object.
-            If d.Tables(0).Rows.Count = 0 Then Return Nothing
-            cb.strUID = d.Tables(0).Rows(0)("UID").ToString
-            cb.CustomerID = d.Tables(0).Rows(0)("CustomerID").ToString
-            cb.CompanyID = d.Tables(0).Rows(0)("CompanyID").ToString
-            cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
-            cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
-            cb.BankType = d.Tables(0).Rows(0)("Active")
-            cb.bActive = Convert.ToBoolean(d.Tables(0).Rows(0)("Active"))
-            cb.Memo = d.Tables(0).Rows(0)("Memo")
-            cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
-            cb.MakerID = d.Tables(0).Rows(0)("MakerID")
+            If ds.Tables(0).Rows.Count = 0 Then Return Nothing
+            cb.strUID = ds.Tables(0).Rows(0)("UID").ToString
+            cb.CustomerID = ds.Tables(0).Rows(0)("CustomerID").ToString
+            cb.CompanyID = ds.Tables(0).Rows(0)("CompanyID").ToString
+            cb.BankID = ds.Tables(0).Rows(0)("BankID").ToString
+            cb.AccountNumber = ds.Tables(0).Rows(0)("AcctNo").ToString
+            cb.BankType = ds.Tables(0).Rows(0)("Active")
+            cb.bActive = Convert.ToBoolean(ds.Tables(0).Rows(0)("Active"))
+            cb.Memo = ds.Tables(0).Rows(0)("Memo")
+            cb.dtLastUsed = ds.Tables(0).Rows(0)("LastUsed")
+            cb.MakerID = ds.Tables(0).Rows(0)("MakerID")
             Return cb
         Catch ex As Exception
             Throw ex
@@ -272,7 +272,7 @@ Imports System.Security.Cryptography
 
     Public Function GetCustomerBank(ByVal CustomerID As String, ByVal RoutingNumber As String, ByVal AccountNumber As String) As CustomerBanks
         Try
-            Dim d As DataSet
+            Dim ds As DataSet
             Dim cb As New CustomerBanks(data)
             ' The routing number is matched through Banks, and the customer must match too. An
             ' account number held by another customer does not match.
@@ -280,18 +280,18 @@ Imports System.Security.Cryptography
                                     " INNER JOIN Banks ON CustBanks.BankID = Banks.BankID" & _
                                     " INNER JOIN Customers ON Customers.CustomerID = CustBanks.CustomerID" & _
                                     " WHERE Banks.RoutingNo = '" & rq(RoutingNumber) & "' AND CustBanks.AcctNo = '" & rq(AccountNumber) & "' AND Customers.CustomerID = '" & rq(CustomerID) & "'"
-            d = data.ExecuteDataset(data.GetConnectionString, strBase)
-            If d.Tables(0).Rows.Count = 0 Then Return Nothing
-            cb.strUID = d.Tables(0).Rows(0)("UID").ToString
-            cb.CustomerID = d.Tables(0).Rows(0)("CustomerID").ToString
-            cb.CompanyID = d.Tables(0).Rows(0)("CompanyID").ToString
-            cb.BankID = d.Tables(0).Rows(0)("BankID").ToString
-            cb.AccountNumber = d.Tables(0).Rows(0)("AcctNo").ToString
-            cb.BankType = d.Tables(0).Rows(0)("Active")
-            cb.bActive = Convert.ToBoolean(d.Tables(0).Rows(0)("Active"))
-            cb.Memo = d.Tables(0).Rows(0)("Memo")
-            cb.dtLastUsed = d.Tables(0).Rows(0)("LastUsed")
-            cb.MakerID = d.Tables(0).Rows(0)("MakerID")
+            ds = data.ExecuteDataset(data.GetConnectionString, strBase)
+            If ds.Tables(0).Rows.Count = 0 Then Return Nothing
+            cb.strUID = ds.Tables(0).Rows(0)("UID").ToString
+            cb.CustomerID = ds.Tables(0).Rows(0)("CustomerID").ToString
+            cb.CompanyID = ds.Tables(0).Rows(0)("CompanyID").ToString
+            cb.BankID = ds.Tables(0).Rows(0)("BankID").ToString
+            cb.AccountNumber = ds.Tables(0).Rows(0)("AcctNo").ToString
+            cb.BankType = ds.Tables(0).Rows(0)("Active")
+            cb.bActive = Convert.ToBoolean(ds.Tables(0).Rows(0)("Active"))
+            cb.Memo = ds.Tables(0).Rows(0)("Memo")
+            cb.dtLastUsed = ds.Tables(0).Rows(0)("LastUsed")
+            cb.MakerID = ds.Tables(0).Rows(0)("MakerID")
             Return cb
         Catch ex As Exception
             Throw ex
@@ -314,22 +314,19 @@ Imports System.Security.Cryptography
         Try
             Dim strUID As String
             If OverrideUID = False Then
-                Dim gd As System.Guid
-                gd = System.Guid.NewGuid
-                strUID = gd.ToString
+                strUID = System.Guid.NewGuid.ToString
             Else
                 strUID = Me.strUID
             End If
 
-            Dim s As String
-            Dim b As Boolean
-            Dim d As New DataSet
+            Dim strSQL As String
+            Dim bResult As Boolean
             ' Active is not written here. DummyMode goes in as a bare number, not a quoted string.
-            s = "INSERT INTO CustBanks (UID, CustomerID, CompanyID, BankID, AcctNo, DummyMode, Memo, MakerID) VALUES('" & rq(strUID) & "','" & rq(strCustomerID) & "','" & rq(strCompanyID) & "','" & rq(strBankID) & "','" & rq(strAcctNo) & "'," & bDummyMode & ",'" & rq(strMemo) & "','" & rq(MakerID) & "')"
-            b = data.ExecuteNonQuery(data.GetConnectionString, s)
+            strSQL = "INSERT INTO CustBanks (UID, CustomerID, CompanyID, BankID, AcctNo, DummyMode, Memo, MakerID) VALUES('" & rq(strUID) & "','" & rq(strCustomerID) & "','" & rq(strCompanyID) & "','" & rq(strBankID) & "','" & rq(strAcctNo) & "'," & bDummyMode & ",'" & rq(strMemo) & "','" & rq(MakerID) & "')"
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             ' ExecuteNonQuery reports failure by returning False, and the error is then raised
             ' from LastDataError.
-            If b = False Then
+            If bResult = False Then
                 Throw data.LastDataError.GetException
             End If
             ' The UID is stored only after the insert succeeds, so a failed insert leaves the
@@ -342,14 +339,13 @@ Imports System.Security.Cryptography
 
     Public Sub Update()
         Try
-            Dim s As String
-            Dim b As Boolean
-            Dim d As New DataSet
+            Dim strSQL As String
+            Dim bResult As Boolean
             ' Only AcctNo, Memo and MakerID change. CustomerID, CompanyID, BankID and the active
             ' state stay as stored.
-            s = "UPDATE CustBanks SET AcctNo = '" & rq(strAcctNo) & "', Memo = '" & rq(strMemo) & "', MakerID = '" & rq(MakerID) & "' WHERE UID = '" & rq(strUID) & "'"
-            b = data.ExecuteNonQuery(data.GetConnectionString, s)
-            If b = False Then
+            strSQL = "UPDATE CustBanks SET AcctNo = '" & rq(strAcctNo) & "', Memo = '" & rq(strMemo) & "', MakerID = '" & rq(MakerID) & "' WHERE UID = '" & rq(strUID) & "'"
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            If bResult = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -370,15 +366,15 @@ Imports System.Security.Cryptography
     ''' </summary>
     Public Sub Delete(ByVal MakePermanent As Boolean)
         Try
-            Dim b As Boolean
-            Dim s As String
+            Dim bResult As Boolean
+            Dim strSQL As String
             If MakePermanent = True Then
-                s = "DELETE FROM CustBanks WHERE UID = '" & rq(strUID) & "'"
+                strSQL = "DELETE FROM CustBanks WHERE UID = '" & rq(strUID) & "'"
             Else
-                s = "UPDATE CustBanks SET Active = 0 WHERE UID = '" & rq(strUID) & "'"
+                strSQL = "UPDATE CustBanks SET Active = 0 WHERE UID = '" & rq(strUID) & "'"
             End If
-            b = data.ExecuteNonQuery(data.GetConnectionString, s)
-            If b = False Then
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            If bResult = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -391,11 +387,11 @@ Imports System.Security.Cryptography
     ''' </summary>
     Public Sub UnDelete()
         Try
-            Dim b As Boolean
-            Dim s As String
-            s = "UPDATE CustBanks SET Active = 1 WHERE UID = '" & rq(strUID) & "'"
-            b = data.ExecuteNonQuery(data.GetConnectionString, s)
-            If b = False Then
+            Dim bResult As Boolean
+            Dim strSQL As String
+            strSQL = "UPDATE CustBanks SET Active = 1 WHERE UID = '" & rq(strUID) & "'"
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            If bResult = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception

@@ -66,15 +66,15 @@ Public Class DNCList
     End Property
     Public Sub Add()
         Try
-            Dim strTemp As String = System.Guid.NewGuid.ToString
+            Dim strNewUID As String = System.Guid.NewGuid.ToString
             Dim strSQL As String = "INSERT INTO DNCList (UID, MatchType, MatchText, Warn, Prevent)"
             ' CInt(True) is -1 in VB, so Math.Abs turns True into 1 and False into 0 for the Warn
             ' and Prevent columns.
-            strSQL &= " VALUES('" & strTemp & "'," & intMatchType & ",'" & rq(strMatchText) & "'," & Math.Abs(CInt(bWarn)) & "," & Math.Abs(CInt(bPrevent)) & ")"
+            strSQL &= " VALUES('" & strNewUID & "'," & intMatchType & ",'" & rq(strMatchText) & "'," & Math.Abs(CInt(bWarn)) & "," & Math.Abs(CInt(bPrevent)) & ")"
             Dim ret As Boolean = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If Not ret Then Throw data.LastDataError.GetException()
             ' UID is set only after the insert succeeds, so a failed Add leaves it as it was.
-            strUID = strTemp
+            strUID = strNewUID
         Catch ex As Exception
             Throw ex
         End Try
@@ -172,21 +172,21 @@ Public Class DNCList
     Public Function GetDNCItem(ByVal strUID As String) As DNCList
         Try
             Dim dsT As DataSet
-            Dim load As New DNCList(data)
+            Dim objDNC As New DNCList(data)
             Dim strSQL As String = "SELECT * FROM DNCList WHERE UID = '" & rq(strUID) & "'"
             dsT = data.ExecuteDataset(data.GetConnectionString, strSQL)
             If dsT.Tables(0).Rows.Count() = 0 Then
                 Return Nothing
             Else
-                load.strUID = dsT.Tables(0).Rows(0).Item("UID").ToString
-                load.MatchType = CInt(dsT.Tables(0).Rows(0).Item("MatchType"))
-                load.MatchText = dsT.Tables(0).Rows(0).Item("MatchText").ToString
-                load.Warn = CBool(dsT.Tables(0).Rows(0).Item("Warn"))
-                load.Prevent = CBool(dsT.Tables(0).Rows(0).Item("Prevent"))
-                Return load
+                objDNC.strUID = dsT.Tables(0).Rows(0).Item("UID").ToString
+                objDNC.MatchType = CInt(dsT.Tables(0).Rows(0).Item("MatchType"))
+                objDNC.MatchText = dsT.Tables(0).Rows(0).Item("MatchText").ToString
+                objDNC.Warn = CBool(dsT.Tables(0).Rows(0).Item("Warn"))
+                objDNC.Prevent = CBool(dsT.Tables(0).Rows(0).Item("Prevent"))
+                Return objDNC
             End If
-        Catch XT As Exception
-            Throw XT
+        Catch ex As Exception
+            Throw ex
         End Try
 
     End Function

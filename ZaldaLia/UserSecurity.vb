@@ -116,28 +116,28 @@ Public Class UserSecurity
     End Function
     Public Sub AddNew()
         Try
-            Dim myID As String = System.Guid.NewGuid().ToString()
-            Dim strSQL As String, intResult As Boolean
+            Dim strNewUID As String = System.Guid.NewGuid().ToString()
+            Dim strSQL As String, bResult As Boolean
 
             strSQL = "INSERT INTO Security (UserID, SiteID, UserName, Password, AccessType, UserType, Reports, RFID)"
-            strSQL += " VALUES('" & myID & "','" & rq(strSiteID) & "','" & rq(strUserName) & "','" & rq(strPassword) & "'," & lngAccessType & "," & lngUserType & ",'" & rq(strReports) & "','" & rq(RFID) & "')"
+            strSQL += " VALUES('" & strNewUID & "','" & rq(strSiteID) & "','" & rq(strUserName) & "','" & rq(strPassword) & "'," & lngAccessType & "," & lngUserType & ",'" & rq(strReports) & "','" & rq(RFID) & "')"
 
-            intResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
 
-            If Not intResult Then Throw data.LastDataError.GetException
-            strUID = myID
+            If Not bResult Then Throw data.LastDataError.GetException
+            strUID = strNewUID
         Catch ex As Exception
             Throw ex
         End Try
     End Sub
     Public Sub Update()
         Try
-            Dim strSQL As String, intResult As Boolean
+            Dim strSQL As String, bResult As Boolean
 
             strSQL = "UPDATE Security SET SiteID = '" & rq(strSiteID) & "', UserName = '" & rq(strUserName) & "', Password = '" & rq(strPassword) & "', AccessType = " & lngAccessType & ", UserType = " & lngUserType & ", Reports = '" & rq(strReports) & "', RFID = '" & rq(RFID) & "' WHERE UserID = '" & strUID & "'"
-            intResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
 
-            If Not intResult Then Throw data.LastDataError.GetException()
+            If Not bResult Then Throw data.LastDataError.GetException()
         Catch ex As Exception
             Throw ex
         End Try
@@ -162,7 +162,7 @@ Public Class UserSecurity
     End Function
     Public Function Find(ByVal OrderBy As String, ByVal Direction As Direction) As UserSecurity()
         Try
-            Dim objData() As UserSecurity = {}
+            Dim objUsers() As UserSecurity = {}
             Dim ds As DataSet
             Dim strSQL As String = ""
 
@@ -192,20 +192,20 @@ Public Class UserSecurity
                 End Select
             End If
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
-            ReDim objData(ds.Tables(0).Rows.Count - 1)
+            ReDim objUsers(ds.Tables(0).Rows.Count - 1)
             For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
-                objData(i) = New UserSecurity(data)
-                objData(i).strUID = ds.Tables(0).Rows(i)("UserID")
-                objData(i).strSiteID = ds.Tables(0).Rows(i)("SiteID")
-                objData(i).UserName = ds.Tables(0).Rows(i)("UserName")
-                objData(i).Password = ds.Tables(0).Rows(i)("Password")
-                objData(i).AccessType = ds.Tables(0).Rows(i)("AccessType")
-                objData(i).UserType = ds.Tables(0).Rows(i)("UserType")
-                objData(i).Reports = ds.Tables(0).Rows(i)("Reports")
-                objData(i).RFID = ds.Tables(0).Rows(i)("RFID")
+                objUsers(i) = New UserSecurity(data)
+                objUsers(i).strUID = ds.Tables(0).Rows(i)("UserID")
+                objUsers(i).strSiteID = ds.Tables(0).Rows(i)("SiteID")
+                objUsers(i).UserName = ds.Tables(0).Rows(i)("UserName")
+                objUsers(i).Password = ds.Tables(0).Rows(i)("Password")
+                objUsers(i).AccessType = ds.Tables(0).Rows(i)("AccessType")
+                objUsers(i).UserType = ds.Tables(0).Rows(i)("UserType")
+                objUsers(i).Reports = ds.Tables(0).Rows(i)("Reports")
+                objUsers(i).RFID = ds.Tables(0).Rows(i)("RFID")
             Next
 
-            Return objData
+            Return objUsers
         Catch ex As Exception
             Throw ex
         End Try
@@ -282,10 +282,10 @@ Public Class UserSecurity
     End Function
     Public Sub Delete(ByVal User As UserSecurity)
         Try
-            Dim strSQL As String, intResult As Boolean
+            Dim strSQL As String, bResult As Boolean
             strSQL = "DELETE FROM Security WHERE UserID = '" & User.UID & "'"
-            intResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
-            If Not intResult Then Throw data.LastDataError.GetException()
+            bResult = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
+            If Not bResult Then Throw data.LastDataError.GetException()
 
         Catch ex As Exception
             Throw ex
