@@ -241,7 +241,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET CheckImageS1 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET CheckImageS1 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -267,7 +267,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET CheckImageS2 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET CheckImageS2 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -339,7 +339,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET BadCheckImageS1 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET BadCheckImageS1 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -365,7 +365,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET BadCheckImageS2 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET BadCheckImageS2 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -437,7 +437,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET AddImage1 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET AddImage1 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -462,7 +462,7 @@ Public Class Check
                 End If
             Else
                 Dim blnOK As Boolean
-                blnOK = CType(data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET AddImage2 = '' WHERE CheckID = '" & rq(Me.UID) & "'"), Boolean)
+                blnOK = data.ExecuteNonQuery(data.GetConnectionString, "UPDATE Checks SET AddImage2 = '' WHERE CheckID = '" & rq(Me.UID) & "'")
 
                 If Not blnOK Then
                     Throw data.LastDataError.GetException
@@ -523,8 +523,7 @@ Public Class Check
             Dim ID As String
 
             If Not OverrideUID Then
-                Dim myNewGUID As Guid = Guid.NewGuid()
-                ID = myNewGUID.ToString
+                ID = Guid.NewGuid().ToString
             Else
                 ID = strUID
             End If

@@ -136,14 +136,13 @@ Public Class Drawer
             ' throws, the row stays with no opening entry and GetDrawerOpeningBalance returns -1.
             AddToDrawer(m_CurrentFunds, eEntryType.OpeningBalance, "")
             Return m_UID
-        Catch xX As Exception
-            Throw xX
+        Catch ex As Exception
+            Throw ex
         End Try
     End Function
     Public Function GetUserDrawer(ByVal DateOpened As Date, ByVal UserID As String) As Drawer
         Try
             Dim dsT As New DataSet
-            Dim dr As Drawer = Nothing
             ' Only open drawers match, across the whole day of DateOpened. When several match, the
             ' first row returned is used.
             dsT = data.ExecuteDataset(data.GetConnectionString, "SELECT * FROM Drawer WHERE CurrentStatus = 1 AND DateOpened BETWEEN '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened.Date & " 12:00:00 AM") & "' AND '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened.Date & " 11:59:59 PM") & "' AND UserID = '" & rq(UserID) & "'")
@@ -159,7 +158,6 @@ Public Class Drawer
     Public Function GetDrawer(ByVal DateOpened As Date, ByVal DrawerNumber As Integer) As Drawer
         Try
             Dim dsT As New DataSet
-            Dim dr As Drawer = Nothing
             ' This is an exact match on DateOpened, time included.
             dsT = data.ExecuteDataset(data.GetConnectionString, "SELECT * FROM Drawer WHERE DateOpened = '" & ConvertToDateTime(data.LoginInfo.DatabaseType, DateOpened) & "' AND DrawerNo = " & DrawerNumber)
             If dsT.Tables(0).Rows.Count > 0 Then
@@ -322,11 +320,9 @@ Public Class Drawer
     ''' </summary>
     Private Function GetToday() As Date
         Try
-            Dim dtWorkingDate As Date
-            Dim dtTemp As New DataSet
-            dtTemp = data.ExecuteDataset(data.GetConnectionString, "SELECT " & dateSelector)
-            dtWorkingDate = CDate(dtTemp.Tables(0).Rows(0).Item(0)).Date
-            Return dtWorkingDate
+            Dim dsTemp As New DataSet
+            dsTemp = data.ExecuteDataset(data.GetConnectionString, "SELECT " & dateSelector)
+            Return CDate(dsTemp.Tables(0).Rows(0).Item(0)).Date
         Catch
             Return Today()
         End Try

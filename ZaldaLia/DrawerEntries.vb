@@ -104,11 +104,11 @@ Public Class DrawerEntries
             sSQL = sSQL & " VALUES('" & m_UID & "','" & rq(m_DrawerID) & "','" & ConvertToDateTime(data.LoginInfo.DatabaseType, m_EntryDate) & "'," & _
                 m_EntryAmount.ToString(CultureInfo.InvariantCulture) & "," & m_EntryType & ",'" & rq(m_TransactionID) & "','" & rq(m_Memo) & "')"
 
-            Dim b As Boolean
+            Dim bSuccessful As Boolean
 
-            b = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
+            bSuccessful = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
 
-            If b = False Then
+            If bSuccessful = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -117,12 +117,12 @@ Public Class DrawerEntries
     End Sub
 
     Public Sub Remove()
-        Dim b As Boolean
+        Dim bSuccessful As Boolean
 
         Try
-            b = data.ExecuteNonQuery(data.GetConnectionString, "DELETE FROM DrawerEntries WHERE UID = '" & m_UID & "'")
+            bSuccessful = data.ExecuteNonQuery(data.GetConnectionString, "DELETE FROM DrawerEntries WHERE UID = '" & m_UID & "'")
 
-            If b = False Then
+            If bSuccessful = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -131,13 +131,13 @@ Public Class DrawerEntries
     End Sub
 
     Public Sub RemoveAll()
-        Dim b As Boolean
+        Dim bSuccessful As Boolean
 
         Try
             ' This deletes every entry for the current DrawerID, not only this row.
-            b = data.ExecuteNonQuery(data.GetConnectionString, "DELETE FROM DrawerEntries WHERE DrawerID = '" & rq(m_DrawerID) & "'")
+            bSuccessful = data.ExecuteNonQuery(data.GetConnectionString, "DELETE FROM DrawerEntries WHERE DrawerID = '" & rq(m_DrawerID) & "'")
 
-            If b = False Then
+            If bSuccessful = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception

@@ -70,18 +70,18 @@ Public Class OtherCharges
 
     Public Function GetOtherCharge(ByVal strUID As String) As OtherCharges
         Try
-            Dim query As String, ds As DataSet, i As Integer
+            Dim query As String, ds As DataSet
             Dim OtherCH As OtherCharges = Nothing
             query = "SELECT * FROM OtherCharges WHERE UID = '" & rq(strUID) & "'"
             ds = data.ExecuteDataset(data.GetConnectionString(), query)
             If ds.Tables(0).Rows.Count > 0 Then
                 OtherCH = New OtherCharges(data)
-                OtherCH.strUID = ds.Tables(0).Rows(i)("UID")
-                OtherCH.TransactionID = ds.Tables(0).Rows(i)("TransactionID")
-                OtherCH.ItemName = ds.Tables(0).Rows(i)("ItemName")
-                OtherCH.ItemDescription = ds.Tables(0).Rows(i)("ItemDescription")
-                OtherCH.Quantity = ds.Tables(0).Rows(i)("Quantity")
-                OtherCH.PriceEach = ds.Tables(0).Rows(i)("PriceEa")
+                OtherCH.strUID = ds.Tables(0).Rows(0)("UID")
+                OtherCH.TransactionID = ds.Tables(0).Rows(0)("TransactionID")
+                OtherCH.ItemName = ds.Tables(0).Rows(0)("ItemName")
+                OtherCH.ItemDescription = ds.Tables(0).Rows(0)("ItemDescription")
+                OtherCH.Quantity = ds.Tables(0).Rows(0)("Quantity")
+                OtherCH.PriceEach = ds.Tables(0).Rows(0)("PriceEa")
             End If
             Return OtherCH
         Catch ex As Exception
@@ -114,7 +114,6 @@ Public Class OtherCharges
     Public Function GetOtherChargesTotal() As Double
         Try
             Dim query As String, ds As DataSet, i As Integer
-            Dim OtherCH() As OtherCharges = Nothing
             Dim total As Double = 0
             query = "SELECT * FROM OtherCharges WHERE TransactionID = '" & rq(TransactionID) & "'"
             ds = data.ExecuteDataset(data.GetConnectionString(), query)
@@ -137,19 +136,19 @@ Public Class OtherCharges
 
     Public Sub AddNew(ByVal OverrideUID As Boolean)
         Try
-            Dim sql As String, success As Boolean, uid As String
+            Dim sql As String, success As Boolean, strNewUID As String
             If Not OverrideUID Then
-                uid = Guid.NewGuid().ToString()
+                strNewUID = Guid.NewGuid().ToString()
             Else
-                uid = strUID
+                strNewUID = strUID
             End If
             sql = "INSERT INTO OtherCharges (UID, TransactionID, ItemName, ItemDescription, Quantity, PriceEa)"
-            sql += " VALUES('" & rq(uid) & "','" & rq(strTransID) & "','" & rq(strItemName) & "','" & rq(strItemDescription) & "'," & intQuantity & "," & dblPriceEach.ToString(CultureInfo.InvariantCulture) & ")"
+            sql += " VALUES('" & rq(strNewUID) & "','" & rq(strTransID) & "','" & rq(strItemName) & "','" & rq(strItemDescription) & "'," & intQuantity & "," & dblPriceEach.ToString(CultureInfo.InvariantCulture) & ")"
             success = data.ExecuteNonQuery(data.GetConnectionString(), sql)
             If Not success Then
                 Throw data.LastDataError.GetException
             Else
-                strUID = uid
+                strUID = strNewUID
             End If
         Catch ex As Exception
             Throw ex

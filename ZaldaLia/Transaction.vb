@@ -102,8 +102,7 @@ Public Class Transaction
         Try
             Dim strNewUID As String
             If OverrideUID = False Then
-                Dim NewGuid As Guid = System.Guid.NewGuid
-                strNewUID = NewGuid.ToString
+                strNewUID = System.Guid.NewGuid.ToString
             Else
                 strNewUID = strUID
             End If
