@@ -86,7 +86,7 @@ Public Class Employer
         ' loaded by GetEmployer, instead of a new one being made.
         Try
             Dim sSQL As String = ""
-            Dim b As Boolean
+            Dim bSuccess As Boolean
             Dim sUID As String
 
             If OverrideUID = False Then
@@ -142,9 +142,9 @@ Public Class Employer
             sSQL = sSQL & ")"
 
 
-            b = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
 
-            If b = False Then
+            If bSuccess = False Then
                 Throw data.LastDataError.GetException
             End If
 
@@ -163,7 +163,7 @@ Public Class Employer
     Public Sub Update()
         Try
             Dim sSQL As String = ""
-            Dim b As Boolean
+            Dim bSuccess As Boolean
 
             sSQL = ""
             ' Active and LastUsed are never written here. Active changes only through Delete and
@@ -189,9 +189,9 @@ Public Class Employer
             ' UID is set only by AddNew or GetEmployer, so call one of them before Update.
             sSQL = sSQL & " WHERE UID = '" & Me.UID & "'"
 
-            b = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
 
-            If b = False Then
+            If bSuccess = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -397,7 +397,7 @@ Public Class Employer
     Public Sub Delete(ByVal MakePermanent As Boolean)
         Try
             Dim sSQL As String = ""
-            Dim b As Boolean
+            Dim bSuccess As Boolean
 
             sSQL = ""
 
@@ -407,9 +407,9 @@ Public Class Employer
                 sSQL = "UPDATE Employers SET Active = 0 WHERE UID = '" & strUID & "'"
             End If
 
-            b = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
 
-            If b = False Then
+            If bSuccess = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception
@@ -423,14 +423,14 @@ Public Class Employer
     Public Sub UnDelete()
         Try
             Dim sSQL As String = ""
-            Dim b As Boolean
+            Dim bSuccess As Boolean
 
             sSQL = ""
             sSQL = "UPDATE Employers SET Active = 1 WHERE UID = '" & strUID & "'"
 
-            b = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, sSQL)
 
-            If b = False Then
+            If bSuccess = False Then
                 Throw data.LastDataError.GetException
             End If
         Catch ex As Exception

@@ -223,12 +223,12 @@ Imports PeldaLin
     ''' repeat, the first row wins. When nothing matches it returns the literal string
     ''' "Nothing", and callers compare against that string.
     ''' </summary>
-    Private Function GetFeeTableID(ByVal TableName As String) As String
+    Private Function GetFeeTableID(ByVal strTableName As String) As String
         Try
             Dim ds As New DataSet
             Dim strSQL As String
 
-            strSQL = "SELECT * FROM FeeTable WHERE TableName = '" & Replace(TableName, "'", "''") & "'"
+            strSQL = "SELECT * FROM FeeTable WHERE TableName = '" & Replace(strTableName, "'", "''") & "'"
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
             If ds.Tables(0).Rows.Count > 0 Then
                 Return ds.Tables(0).Rows(0)("UID").ToString
@@ -379,10 +379,9 @@ Imports PeldaLin
     End Function
     Public Sub AddNew()
         Dim blnSuccess As Boolean
-        Dim strUID As String
+        Dim strNewUID As String
         Dim strSQL As String
         Dim strTableID As String
-        Dim xUID As Guid
 
         Try
             ' The first fee added under a new table name creates that table.
@@ -391,18 +390,17 @@ Imports PeldaLin
                 strTableID = AddNewTable(strFeeTable)
             End If
 
-            xUID = Guid.NewGuid
-            strUID = xUID.ToString
+            strNewUID = Guid.NewGuid.ToString
 
             strSQL = "INSERT INTO Fees (FeeID, FeeTableUID, StartAmount, EndAmount, FeeAmount, AdditionalCharge, AutoRound, RoundType )"
-            strSQL &= " VALUES('" & strUID & "','" & strTableID & "'," & dblStartAmount.ToString(CultureInfo.InvariantCulture) & "," & dblEndAmount.ToString(CultureInfo.InvariantCulture) & ",'" & Replace(strFeeAmount, "'", "''") & "'," & dblAdditionalCharge.ToString(CultureInfo.InvariantCulture) & "," & intRound & "," & intRoundType & ")"
+            strSQL &= " VALUES('" & strNewUID & "','" & strTableID & "'," & dblStartAmount.ToString(CultureInfo.InvariantCulture) & "," & dblEndAmount.ToString(CultureInfo.InvariantCulture) & ",'" & Replace(strFeeAmount, "'", "''") & "'," & dblAdditionalCharge.ToString(CultureInfo.InvariantCulture) & "," & intRound & "," & intRoundType & ")"
             blnSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If blnSuccess = False Then
                 Throw data.LastDataError.GetException
             Else
                 ' UID is set only after the insert succeeds, so a failed AddNew leaves it
                 ' unchanged.
-                Me.strUID = strUID
+                strUID = strNewUID
             End If
         Catch ex As Exception
             Throw ex
@@ -467,13 +465,13 @@ Imports PeldaLin
     ''' </summary>
     Public Sub DeleteTable(ByVal TableName As String)
         Dim strTableUID As String
-        Dim FeeTable As Fee
+        Dim oFee As Fee
         Dim blnSuccess As Boolean
         Dim strSQL As String
         Try
-            FeeTable = New Fee(data)
+            oFee = New Fee(data)
             strSQL = ""
-            strTableUID = FeeTable.GetFeeTableID(TableName)
+            strTableUID = oFee.GetFeeTableID(TableName)
 
             strSQL = "DELETE FROM Fees WHERE FeeTableUID = '" & strTableUID & "'"
             blnSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
@@ -596,34 +594,31 @@ Imports PeldaLin
     Public Function GetFee(ByVal strUID As String) As Fee
         Try
             Dim ds As DataSet, strSQL As String
-            Dim FEES As Fee
-            Dim Table As FeeTable
-            FEES = New Fee(data)
+            Dim oFee As Fee
+            oFee = New Fee(data)
             strSQL = "SELECT * FROM Fees WHERE FeeID = '" & Replace(strUID, "'", "''") & "'"
             ds = data.ExecuteDataset(data.GetConnectionString, strSQL)
 
             If ds.Tables(0).Rows.Count = 0 Then Throw New ApplicationException("Fee does not exist!")
 
-            Table = New FeeTable
+            oFee.strUID = ds.Tables(0).Rows(0)("FeeID").ToString
+            oFee.TableName = GetFeeTableName(ds.Tables(0).Rows(0)("FeeTableUID"))
+            oFee.StartAmount = CDbl(ds.Tables(0).Rows(0)("StartAmount").ToString)
+            oFee.EndAmount = CDbl(ds.Tables(0).Rows(0)("EndAmount").ToString)
+            oFee.FeeAmount = ds.Tables(0).Rows(0)("FeeAmount").ToString
+            oFee.AdditionalCharge = CDbl(ds.Tables(0).Rows(0)("AdditionalCharge").ToString)
+            oFee.Restricted = GetFeeTableRestriction(ds.Tables(0).Rows(0)("FeeTableUID"))
 
-            FEES.strUID = ds.Tables(0).Rows(0)("FeeID").ToString
-            FEES.TableName = GetFeeTableName(ds.Tables(0).Rows(0)("FeeTableUID"))
-            FEES.StartAmount = CDbl(ds.Tables(0).Rows(0)("StartAmount").ToString)
-            FEES.EndAmount = CDbl(ds.Tables(0).Rows(0)("EndAmount").ToString)
-            FEES.FeeAmount = ds.Tables(0).Rows(0)("FeeAmount").ToString
-            FEES.AdditionalCharge = CDbl(ds.Tables(0).Rows(0)("AdditionalCharge").ToString)
-            FEES.Restricted = GetFeeTableRestriction(ds.Tables(0).Rows(0)("FeeTableUID"))
-
-            FEES.RoundType = CType(ds.Tables(0).Rows(0)("RoundType"), Fee.RoundTypes)
-            FEES.Round = CType(ds.Tables(0).Rows(0)("AutoRound"), Fee.eRound)
-            FEES.IsDefault = GetFeeTableDefault(ds.Tables(0).Rows(0)("FeeTableUID"))
+            oFee.RoundType = CType(ds.Tables(0).Rows(0)("RoundType"), Fee.RoundTypes)
+            oFee.Round = CType(ds.Tables(0).Rows(0)("AutoRound"), Fee.eRound)
+            oFee.IsDefault = GetFeeTableDefault(ds.Tables(0).Rows(0)("FeeTableUID"))
             If GetFeeTableStatus(ds.Tables(0).Rows(0)("FeeTableUID")) = 0 Then
-                FEES.IsTableDeleted = True
+                oFee.IsTableDeleted = True
             Else
-                FEES.IsTableDeleted = False
+                oFee.IsTableDeleted = False
             End If
 
-            Return FEES
+            Return oFee
         Catch ex As Exception
             Throw ex
         End Try

@@ -334,8 +334,7 @@ Public Class Loan
             Dim strSQL As String
             Dim newUID As String
             If Not OverrideUID Then
-                Dim tmp As Guid = Guid.NewGuid()
-                newUID = tmp.ToString()
+                newUID = Guid.NewGuid().ToString()
             Else
                 newUID = strUID
             End If
@@ -514,7 +513,7 @@ Public Class Loan
         Try
             ' A TopN of 0 means no practical limit. The parameterless overloads use 100.
             If TopN = 0 Then TopN = 1000000000
-            Dim users(-1) As Loan
+            Dim loans(-1) As Loan
             Dim strSQL As String = ""
 
             strSQL += BuildSQLStatement(data.LoginInfo.DatabaseType, "CustomerUID", CustomerUID, DataType.oString)
@@ -553,15 +552,15 @@ Public Class Loan
             Dim ds As DataSet = data.ExecuteDataset(data.GetConnectionString(), strSQL)
             ' If no rows match, ReDim to -1 leaves a zero-length array, so the caller gets an
             ' empty array, never Nothing.
-            ReDim users(ds.Tables(0).Rows.Count - 1)
+            ReDim loans(ds.Tables(0).Rows.Count - 1)
             For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
-                users(i) = New Loan(data)
+                loans(i) = New Loan(data)
                 ' Each row is reloaded by UID through GetLoan, so every result carries its
                 ' images and linked records. Each row costs one more query plus the linked
                 ' lookups.
-                users(i) = GetLoan(ds.Tables(0).Rows(i)("UID"))
+                loans(i) = GetLoan(ds.Tables(0).Rows(i)("UID"))
             Next
-            Return users
+            Return loans
         Catch ex As Exception
             Throw ex
         End Try

@@ -70,15 +70,14 @@ Public Class LoanReference
         Try
             Dim strSQL As String
             Dim bResult As Boolean
-            Dim strRefUid As String
+            Dim strNewUID As String
 
             ' OverrideUID keeps the current strUID. Only a successful AddNew or GetLoanReference
             ' sets that field.
             If Not OverrideUID Then
-                Dim newGuid As Guid = Guid.NewGuid
-                strRefUid = newGuid.ToString
+                strNewUID = Guid.NewGuid.ToString
             Else
-                strRefUid = strUID
+                strNewUID = strUID
             End If
 
             strSQL = ""
@@ -100,7 +99,7 @@ Public Class LoanReference
             strSQL &= ",Relationship"
             strSQL &= ",Notes"
             strSQL &= ")"
-            strSQL &= " VALUES('" & rq(strRefUid) & "'"
+            strSQL &= " VALUES('" & rq(strNewUID) & "'"
             strSQL &= ",'" & rq(ReferenceUID) & "'"
             strSQL &= ",'" & rq(FirstName) & "'"
             strSQL &= ",'" & rq(MiddleInitial) & "'"
@@ -124,7 +123,7 @@ Public Class LoanReference
             Else
                 ' The key is stored only after the insert succeeds, so a failed insert leaves UID
                 ' unchanged.
-                strUID = strRefUid
+                strUID = strNewUID
             End If
 
         Catch ex As Exception
@@ -266,7 +265,7 @@ Public Class LoanReference
     ''' </summary>
     Public Function GetLoanReference(strUID As String) As LoanReference
         Try
-            Dim oCurrent As New LoanReference(data)
+            Dim oReference As New LoanReference(data)
             Dim strSQL As String
             Dim ds As DataSet
 
@@ -275,27 +274,27 @@ Public Class LoanReference
             ' Returns Nothing when no row has this UID.
             If ds.Tables(0).Rows.Count = 0 Then Return Nothing
 
-            oCurrent.strUID = ds.Tables(0).Rows(0).Item("UID").ToString
-            oCurrent.ReferenceUID = ds.Tables(0).Rows(0).Item("ReferenceUID").ToString
-            oCurrent.FirstName = ds.Tables(0).Rows(0).Item("First").ToString
-            oCurrent.MiddleInitial = ds.Tables(0).Rows(0).Item("MI").ToString
-            oCurrent.LastName = ds.Tables(0).Rows(0).Item("Last").ToString
-            oCurrent.Address1 = ds.Tables(0).Rows(0).Item("Address1").ToString
-            oCurrent.Address2 = ds.Tables(0).Rows(0).Item("Address2").ToString
-            oCurrent.City = ds.Tables(0).Rows(0).Item("City").ToString
-            oCurrent.State = ds.Tables(0).Rows(0).Item("State").ToString
-            oCurrent.ZipCode = ds.Tables(0).Rows(0).Item("ZipCode").ToString
-            oCurrent.HomePhone = ds.Tables(0).Rows(0).Item("Phone").ToString
-            oCurrent.WorkPhone = ds.Tables(0).Rows(0).Item("Work").ToString
-            oCurrent.CellPhone = ds.Tables(0).Rows(0).Item("Cell").ToString
-            oCurrent.Email = ds.Tables(0).Rows(0).Item("Email").ToString
-            oCurrent.Relationship = ds.Tables(0).Rows(0).Item("Relationship").ToString
-            oCurrent.Notes = ds.Tables(0).Rows(0).Item("Notes")
+            oReference.strUID = ds.Tables(0).Rows(0).Item("UID").ToString
+            oReference.ReferenceUID = ds.Tables(0).Rows(0).Item("ReferenceUID").ToString
+            oReference.FirstName = ds.Tables(0).Rows(0).Item("First").ToString
+            oReference.MiddleInitial = ds.Tables(0).Rows(0).Item("MI").ToString
+            oReference.LastName = ds.Tables(0).Rows(0).Item("Last").ToString
+            oReference.Address1 = ds.Tables(0).Rows(0).Item("Address1").ToString
+            oReference.Address2 = ds.Tables(0).Rows(0).Item("Address2").ToString
+            oReference.City = ds.Tables(0).Rows(0).Item("City").ToString
+            oReference.State = ds.Tables(0).Rows(0).Item("State").ToString
+            oReference.ZipCode = ds.Tables(0).Rows(0).Item("ZipCode").ToString
+            oReference.HomePhone = ds.Tables(0).Rows(0).Item("Phone").ToString
+            oReference.WorkPhone = ds.Tables(0).Rows(0).Item("Work").ToString
+            oReference.CellPhone = ds.Tables(0).Rows(0).Item("Cell").ToString
+            oReference.Email = ds.Tables(0).Rows(0).Item("Email").ToString
+            oReference.Relationship = ds.Tables(0).Rows(0).Item("Relationship").ToString
+            oReference.Notes = ds.Tables(0).Rows(0).Item("Notes")
             ' LastUsed is read here but never written by this class.
-            oCurrent.dtLastUsed = ds.Tables(0).Rows(0).Item("LastUsed")
-            oCurrent.Active = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("Active"))
+            oReference.dtLastUsed = ds.Tables(0).Rows(0).Item("LastUsed")
+            oReference.Active = Convert.ToBoolean(ds.Tables(0).Rows(0).Item("Active"))
 
-            Return oCurrent
+            Return oReference
 
         Catch ex As Exception
             Throw ex

@@ -103,10 +103,10 @@ Public Class CustomerDocuments
         Try
 
             Dim bSuccess As Boolean
-            Dim strUID As String
+            Dim strNewUID As String
             Dim strSQL As String
 
-            strUID = System.Guid.NewGuid.ToString
+            strNewUID = System.Guid.NewGuid.ToString
 
             strSQL = ""
 
@@ -120,7 +120,7 @@ Public Class CustomerDocuments
             strSQL &= ",DocumentExtension"
             strSQL &= ",ImagePath"
             strSQL &= ")"
-            strSQL &= " VALUES('" & strUID & "'"
+            strSQL &= " VALUES('" & strNewUID & "'"
             strSQL &= ",'" & Replace(Me.CustomerUID, "'", "''") & "'"
             strSQL &= ",'" & ConvertToDateTime(data.LoginInfo.DatabaseType, Me.DateAdded) & "'"
             strSQL &= ",'" & Main.rq(Me.DocumentName) & "'"
@@ -133,7 +133,7 @@ Public Class CustomerDocuments
             bSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If Not bSuccess Then Throw data.LastDataError.GetException
 
-            Me.strUID = strUID
+            strUID = strNewUID
 
             AddPicture()
 
@@ -345,12 +345,12 @@ Public Class CustomerNotes
         Try
 
             Dim bSuccess As Boolean
-            Dim strUID As String
+            Dim strNewUID As String
 
             If Not OverrideUID Then
-                strUID = Guid.NewGuid.ToString
+                strNewUID = Guid.NewGuid.ToString
             Else
-                strUID = Me.strUID
+                strNewUID = strUID
             End If
 
             Dim strSQL As String = ""
@@ -360,7 +360,7 @@ Public Class CustomerNotes
             strSQL &= "CustomerUID, "
             strSQL &= "Note"
             strSQL &= ")"
-            strSQL &= " VALUES('" & strUID & "'"
+            strSQL &= " VALUES('" & strNewUID & "'"
             strSQL &= ",'" & Replace(Me.strCustomerUID, "'", "''") & "'"
             strSQL &= ",'" & Main.rq(Me.strNote) & "'"
             strSQL &= ")"
@@ -368,7 +368,7 @@ Public Class CustomerNotes
             bSuccess = data.ExecuteNonQuery(data.GetConnectionString, strSQL)
             If Not bSuccess Then Throw data.LastDataError.GetException
 
-            Me.strUID = strUID
+            strUID = strNewUID
 
         Catch ex As Exception
             Throw ex
@@ -412,7 +412,7 @@ Public Class CustomerNotes
 
             Dim i As Integer
 
-            Dim Customers() As CustomerNotes = {}
+            Dim oNotes() As CustomerNotes = {}
             Dim strSQL As String = ""
 
             strSQL &= Main.BuildSQLStatement(data.LoginInfo.DatabaseType, "CustomerUID", strCustomerUID, Main.DataType.oString)
@@ -444,16 +444,16 @@ Public Class CustomerNotes
 
             dsData = data.ExecuteDataset(data.GetConnectionString, strSQL)
 
-            ReDim Customers(0 To dsData.Tables(0).Rows.Count - 1)
+            ReDim oNotes(0 To dsData.Tables(0).Rows.Count - 1)
 
             For i = 0 To dsData.Tables(0).Rows.Count - 1
 
-                Customers(i) = New CustomerNotes(data)
-                Customers(i) = GetCustomerNote(dsData.Tables(0).Rows(i)("UID"))
+                oNotes(i) = New CustomerNotes(data)
+                oNotes(i) = GetCustomerNote(dsData.Tables(0).Rows(i)("UID"))
 
             Next
 
-            Return Customers
+            Return oNotes
 
         Catch ex As Exception
             Throw ex
@@ -471,20 +471,20 @@ Public Class CustomerNotes
     Public Function GetCustomerNote(ByVal strUID As String) As CustomerNotes
         Try
 
-            Dim cust As New CustomerNotes(data)
+            Dim oNote As New CustomerNotes(data)
             Dim strSQL As String = "SELECT * FROM CustomerNotes WHERE UID = '" & Replace(strUID, "'", "''") & "'"
 
             Dim dsData As DataSet = data.ExecuteDataset(data.GetConnectionString, strSQL)
 
             If dsData.Tables(0).Rows.Count = 0 Then Return Nothing
 
-            cust.strUID = dsData.Tables(0).Rows(0)("UID").ToString
-            cust.strCustomerUID = dsData.Tables(0).Rows(0)("CustomerUID").ToString
-            cust.dtNoteDate = dsData.Tables(0).Rows(0)("NoteDate").ToString
-            cust.strNote = dsData.Tables(0).Rows(0)("Note").ToString
-            cust.bActive = Convert.ToBoolean(dsData.Tables(0).Rows(0)("Active"))
+            oNote.strUID = dsData.Tables(0).Rows(0)("UID").ToString
+            oNote.strCustomerUID = dsData.Tables(0).Rows(0)("CustomerUID").ToString
+            oNote.dtNoteDate = dsData.Tables(0).Rows(0)("NoteDate").ToString
+            oNote.strNote = dsData.Tables(0).Rows(0)("Note").ToString
+            oNote.bActive = Convert.ToBoolean(dsData.Tables(0).Rows(0)("Active"))
 
-            Return cust
+            Return oNote
 
         Catch ex As Exception
             Throw ex
@@ -493,29 +493,29 @@ Public Class CustomerNotes
     Public Function GetCustomerNotes(ByVal CustomerID As String) As CustomerNotes()
         Try
 
-            Dim cust() As CustomerNotes = {}
+            Dim oNotes() As CustomerNotes = {}
             Dim strSQL As String = "SELECT * FROM CustomerNotes WHERE CustomerUID = '" & Replace(CustomerID, "'", "''") & "' AND Active = 1 ORDER BY NoteDate DESC"
 
             Dim dsData As DataSet = data.ExecuteDataset(data.GetConnectionString, strSQL)
 
-            If dsData.Tables(0).Rows.Count = 0 Then Return cust
+            If dsData.Tables(0).Rows.Count = 0 Then Return oNotes
 
-            ReDim cust(0 To dsData.Tables(0).Rows.Count - 1)
+            ReDim oNotes(0 To dsData.Tables(0).Rows.Count - 1)
 
             For n As Integer = 0 To dsData.Tables(0).Rows.Count - 1
 
-                ReDim Preserve cust(0 To n)
+                ReDim Preserve oNotes(0 To n)
 
-                cust(n) = New CustomerNotes(data)
-                cust(n).strUID = dsData.Tables(0).Rows(n)("UID").ToString
-                cust(n).strCustomerUID = dsData.Tables(0).Rows(n)("CustomerUID").ToString
-                cust(n).dtNoteDate = dsData.Tables(0).Rows(n)("NoteDate").ToString
-                cust(n).strNote = dsData.Tables(0).Rows(n)("Note").ToString
-                cust(n).bActive = Convert.ToBoolean(dsData.Tables(0).Rows(n)("Active"))
+                oNotes(n) = New CustomerNotes(data)
+                oNotes(n).strUID = dsData.Tables(0).Rows(n)("UID").ToString
+                oNotes(n).strCustomerUID = dsData.Tables(0).Rows(n)("CustomerUID").ToString
+                oNotes(n).dtNoteDate = dsData.Tables(0).Rows(n)("NoteDate").ToString
+                oNotes(n).strNote = dsData.Tables(0).Rows(n)("Note").ToString
+                oNotes(n).bActive = Convert.ToBoolean(dsData.Tables(0).Rows(n)("Active"))
 
             Next
 
-            Return cust
+            Return oNotes
 
         Catch ex As Exception
             Throw ex
@@ -570,12 +570,12 @@ End Class
 #Region "Data Set Helper"
 Public Class DataSetHelper
 
-    Private m_dataArray As String = ""
+    Private m_Data As String = ""
     Friend fld() As Fields
 
     Public ReadOnly Property DataSet() As String
         Get
-            Return m_dataArray
+            Return m_Data
         End Get
     End Property
 
@@ -613,7 +613,7 @@ Public Class DataSetHelper
         Try
 
             fld = Nothing
-            m_dataArray = data
+            m_Data = data
 
             Dim strFields() As String = Split(data, fieldDelimeter, , CompareMethod.Binary)
 
@@ -656,7 +656,6 @@ Public Class Fields
     Private m_Name As String = ""
     Private m_Value As String = ""
     Private m_Index As Integer = 0
-    Private m_Count As Integer = 0
 
     Public Property Name() As String
         Get

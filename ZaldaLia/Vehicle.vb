@@ -158,8 +158,8 @@ Public Class Vehicle
             Else
                 Return Nothing
             End If
-        Catch ex1 As Exception When Err.Number <> 5
-            Throw ex1
+        Catch ex As Exception When Err.Number <> 5
+            Throw ex
         Catch ex As Exception
             Return Nothing
         End Try
@@ -248,13 +248,13 @@ Public Class Vehicle
 
     Public Sub AddNew(ByVal OverrideUID As Boolean)
         Dim Query As String
-        Dim vUID As String
+        Dim strNewUID As String
         Try
-            Dim tmp As Boolean
+            Dim bSuccess As Boolean
             If Not OverrideUID Then
-                vUID = Guid.NewGuid.ToString
+                strNewUID = Guid.NewGuid.ToString
             Else
-                vUID = strUID
+                strNewUID = strUID
             End If
             Query = ""
             Query &= "INSERT INTO Vehicles ("
@@ -273,7 +273,7 @@ Public Class Vehicle
             Query &= ",AddImage1Path"
             Query &= ",AddImage2Path"
             Query &= ")"
-            Query &= " VALUES('" & vUID & "'"
+            Query &= " VALUES('" & strNewUID & "'"
             Query &= ",'" & rq(VIN) & "'"
             Query &= ",'" & rq(Year) & "'"
             Query &= ",'" & rq(Make) & "'"
@@ -288,9 +288,9 @@ Public Class Vehicle
             Query &= ",'" & rq(AdditionalImage1Path) & "'"
             Query &= ",'" & rq(AdditionalImage2Path) & "'"
             Query &= ")"
-            tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
-            If Not tmp Then Throw data.LastDataError.GetException
-            strUID = vUID
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, Query)
+            If Not bSuccess Then Throw data.LastDataError.GetException
+            strUID = strNewUID
             AddPictureS1()
             AddPictureS2()
             AddAdditionalImage1()
@@ -302,7 +302,7 @@ Public Class Vehicle
 
     Public Sub Update()
         Try
-            Dim tmp As Boolean
+            Dim bSuccess As Boolean
             Dim Query As String = ""
             Query = "UPDATE Vehicles SET VIN = '" & rq(VIN) & "'"
             Query &= ",Year = '" & rq(Year) & "'"
@@ -318,8 +318,8 @@ Public Class Vehicle
             Query &= ",AddImage1Path = '" & rq(AdditionalImage1Path) & "'"
             Query &= ",AddImage2Path = '" & rq(AdditionalImage2Path) & "'"
             Query &= " WHERE UID = '" & UID & "'"
-            tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
-            If Not tmp Then Throw data.LastDataError.GetException
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, Query)
+            If Not bSuccess Then Throw data.LastDataError.GetException
             AddPictureS1()
             AddPictureS2()
             AddAdditionalImage1()
@@ -437,15 +437,15 @@ Public Class Vehicle
 
     Public Sub Delete(ByVal MakePermanent As Boolean)
         Try
-            Dim tmp As Boolean
+            Dim bSuccess As Boolean
             Dim Query As String = ""
             If MakePermanent Then
                 Query = "DELETE FROM Vehicles WHERE UID = '" & strUID & "'"
             Else
                 Query = "UPDATE Vehicles SET Active = 0 WHERE UID = '" & strUID & "'"
             End If
-            tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
-            If Not tmp Then Throw data.LastDataError.GetException
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, Query)
+            If Not bSuccess Then Throw data.LastDataError.GetException
         Catch ex As Exception
             Throw ex
         End Try
@@ -453,11 +453,11 @@ Public Class Vehicle
 
     Public Sub UnDelete()
         Try
-            Dim tmp As Boolean
+            Dim bSuccess As Boolean
             Dim Query As String = ""
             Query = "UPDATE Vehicles SET Active = 1 WHERE UID = '" & strUID & "'"
-            tmp = data.ExecuteNonQuery(data.GetConnectionString, Query)
-            If Not tmp Then Throw data.LastDataError.GetException
+            bSuccess = data.ExecuteNonQuery(data.GetConnectionString, Query)
+            If Not bSuccess Then Throw data.LastDataError.GetException
         Catch ex As Exception
             Throw ex
         End Try
