@@ -852,7 +852,7 @@ Public Class CheckReader
             intReturn = 0
             strResult = ""
             ' No local intResult is declared here, so this sets the field behind Result. Each
-            ' document starts as Failed (1) until one of the success branches below sets 0.
+            ' document starts as Failed until one of the success branches below sets Success.
             intResult = Results.Failed
             'Get Check Ready
             If IsScannerReady() = False Then
